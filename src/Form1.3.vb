@@ -8,7 +8,7 @@ Partial Class Form1
 
     End Sub
 
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim Assembly_name As String = My.Application.Info.AssemblyName
         Dim processname As String = System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath)
         ' A change noted in dsk_change1 also counts as an unsaved change.
@@ -28,7 +28,7 @@ Partial Class Form1
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         file_is_opened = False
 
         maaklabels()

@@ -1,0 +1,30 @@
+Imports WindowsApplication2
+
+Public Class StartTests
+    <Fact>
+    Sub Start_NamesTheMenuAndEnablesOnlyOpenAndNewDisks()
+        Dim f As Form1 = Ui.Form()
+        Ui.Run("Form1_Load", f, EventArgs.Empty) ' as at start, whatever ran before
+        Assert.Equal("Open disk", f.Label0.Text)
+        Assert.Equal("New P-code disk", f.Label12.Text)
+        Assert.Equal("New TI disk", f.Label14.Text)
+        Assert.StartsWith("Save as", f.Label2.Text)
+        Dim enabled = Enumerable.Range(0, 17).Where(Function(n) CType(f.Controls("Label" & n), Label).Enabled).ToArray()
+        Assert.Equal(New Integer() {0, 12, 14}, enabled)
+        Assert.Contains(Ui.Items(f.ListBox1), Function(s) s.StartsWith("I made this program"))
+    End Sub
+
+    <Fact>
+    Sub Reload_ReadsTheOpenedFileAgainAndListsItsFiles()
+        Dim f As Form1 = Ui.Form()
+        Dim img As String = Ui.TempFile("reload.dsk")
+        File.WriteAllBytes(img, Ui.PcodeImage("WORK", New PFile("SYSTEM.PASCAL", 2, 4, Ui.Bytes("code")), New PFile("NOTES.TEXT", 3, 4, New Byte(2047) {})))
+        Ui.SetF("geopendfile", img)
+        Ui.ClickLabel(15)
+        Dim rows = Ui.Items(f.ListBox1)
+        Assert.Contains(rows, Function(s) s.Contains("SYSTEM.PASCAL"))
+        Assert.Contains(rows, Function(s) s.Contains("NOTES.TEXT"))
+        Assert.Equal("WORK", f.TextBox2.Text)
+        Assert.Equal(img, f.txt_filenaam.Text)
+    End Sub
+End Class
