@@ -259,10 +259,10 @@ Partial Public Class Form1
             ListBox2.Items.Clear()
 
             ' The first two blocks of a text file are its header (see Tekst_voorblock), so display
-            ' starts at block van + 2; b is the first byte after block tot.
+            ' starts at block van + 2; b is the last byte of block tot.
             a = van + 2
             a = a * 512
-            b = (tot + 1) * 512
+            b = (tot + 1) * 512 - 1
 
             tekst = ""
             For c = a To b
@@ -311,7 +311,7 @@ Partial Public Class Form1
         Dim b As Integer
         a = van + 2
         a = a * 512
-        b = (tot + 1) * 512
+        b = (tot + 1) * 512 - 1
 
         ' The buffer holds 400001 bytes; every saved byte, including added spaces and line ends,
         ' has to fit in it.
@@ -366,7 +366,7 @@ Partial Public Class Form1
         ' Data files have no header, so copying starts at block van itself.
         a = van
         a = a * 512
-        b = (tot + 1) * 512 + 1
+        b = (tot + 1) * 512
 
         ReDim txtbuf(400000)
 
