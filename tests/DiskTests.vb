@@ -1,22 +1,231 @@
 Imports WindowsApplication2
 
 Public Class DiskTests
-    <Fact>
-    Sub Open_ReadsAPcodeSectorImage()
-        Dim img As String = Ui.TempFile("open.dsk")
-        File.WriteAllBytes(img, Ui.PcodeImage("VOL", New PFile("X.TEXT", 3, 4, Ui.PText("a"))))
+    Inherits FormTest
+
+    Private ReadOnly f As Form1 = Ui.Form()
+
+    Private Shared Function Text1() As PFile
+        Return New PFile("HELLO.TEXT", 3, 4, Ui.PText("program hello;", "end."))
+    End Function
+
+    Private Shared Function Disk() As Byte()
+        Return CType(Ui.GetF("buff"), Byte())
+    End Function
+
+    Private Shared Function Word(b() As Byte, at As Integer) As Integer
+        Return b(at) * 256 + b(at + 1)
+    End Function
+
+    ''' <summary>Opens <paramref name="image"/> through Open disk and its file dialog.</summary>
+    Private Shared Sub OpenDisk(name As String, image() As Byte)
+        Dim img As String = Ui.TempFile(name)
+        File.WriteAllBytes(img, image)
         Ui.Answer(img)
         Ui.ClickLabel(0)
-        Assert.Contains(Ui.Items(Ui.Form().ListBox1), Function(r) r.Contains("X.TEXT"))
-        Assert.Equal("VOL", Ui.Form().TextBox2.Text)
+    End Sub
+
+    ''' <summary>Save disk to a new file, answering its dialog; returns the file's bytes.</summary>
+    Private Shared Function SaveDisk(name As String) As Byte()
+        Dim out As String = Ui.TempFile(name)
+        File.Delete(out)
+        Ui.Answer(out)
+        Ui.ClickLabel(1)
+        Return If(File.Exists(out), File.ReadAllBytes(out), Nothing)
+    End Function
+
+    Private Function Enabled() As Integer()
+        Return Enumerable.Range(0, 17).Where(Function(n) Module1.lbl(n).Enabled).ToArray()
+    End Function
+
+    <Fact>
+    Sub Open_TellsPcodeTiAndAlienImagesApart()
+        OpenDisk("open.dsk", Ui.PcodeImage("VOL", {Text1()}))
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
+        Assert.Equal("VOL", f.TextBox2.Text)
+        Assert.StartsWith("Save as Sector Image", f.Label2.Text)
+
+        OpenDisk("ti.dsk", Ui.TiImage("TIFILES", New PFile("FILE1", 0, 20, {})))
+        Assert.Equal("View sector", f.Label4.Text)
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.StartsWith("FILE1") AndAlso r.EndsWith("34-53"))
+        Assert.False(f.Label7.Enabled) ' no P-code jobs on a TI disk
+
+        Dim alien(9999) As Byte
+        For i = 0 To alien.Length - 1 : alien(i) = 65 : Next
+        OpenDisk("alien.dsk", alien)
+        Assert.Equal({0, 12, 14}, Enabled())
+        Assert.Empty(f.ListBox1.Items)
     End Sub
 
     <Fact>
-    Sub Open_EmptyFileSaysSo()
-        Dim img As String = Ui.TempFile("empty.dsk")
-        File.WriteAllBytes(img, New Byte() {})
-        Ui.Answer(img)
-        Ui.ClickLabel(0)
+    Sub Open_EmptyFileSaysSoAndLoadsNothing()
+        OpenDisk("empty.dsk", {})
         Assert.Equal({"File is empty"}, Ui.Messages)
+        Assert.Equal("", f.txt_filenaam.Text)
+    End Sub
+
+    <Fact>
+    Sub Open_CancelReloadsTheFileOpenedBefore()
+        OpenDisk("before.dsk", Ui.PcodeImage("BEFORE", {Text1()}))
+        f.TextBox2.Text = "CHANGED"
+        Ui.Answer(CStr(Nothing)) ' Cancel
+        Ui.ClickLabel(0)
+        Assert.Equal("BEFORE", f.TextBox2.Text)
+    End Sub
+
+    <Fact>
+    Sub SaveAndResave_WriteTheImage()
+        Ui.Open("save.dsk", Text1())
+        Ui.Run("TextBox2_MouseDown", f.TextBox2, Nothing)
+        f.TextBox2.Text = "new one"
+        Dim saved() As Byte = SaveDisk("saved.dsk")
+        Assert.Equal(184320, saved.Length)
+        Assert.Equal("NEWONE", Text.Encoding.ASCII.GetString(saved, 1031, saved(1030)))
+        Assert.Equal(Ui.TempFile("saved.dsk"), f.txt_filenaam.Text)
+
+        f.TextBox2.Text = "again"
+        Ui.ClickLabel(16)
+        saved = File.ReadAllBytes(Ui.TempFile("saved.dsk"))
+        Assert.Equal("AGAIN", Text.Encoding.ASCII.GetString(saved, 1031, saved(1030)))
+    End Sub
+
+    <Fact>
+    Sub SaveAs_ConvertsBetweenSectorAndTrackImagesAndSizes()
+        Ui.Open("sector720.dsk", Text1())
+        Ui.ClickLabel(2)
+        f.Radio8.PerformClick()
+        Assert.Equal(260240, SaveDisk("track720.dsk").Length)
+
+        OpenDisk("track720.dsk", File.ReadAllBytes(Ui.TempFile("track720.dsk")))
+        Assert.StartsWith("Save as Track Image", f.Label2.Text)
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
+        Ui.ClickLabel(2)
+        f.Radio7.PerformClick()
+        Dim back() As Byte = SaveDisk("back720.dsk")
+        Assert.Equal(File.ReadAllBytes(Ui.TempFile("sector720.dsk")), back)
+
+        Ui.ClickLabel(2)
+        f.Radio9.PerformClick()
+        Dim big() As Byte = SaveDisk("sector1440.dsk")
+        Assert.Equal(368640, big.Length)
+        Assert.Equal(1440, Word(big, 10))
+        Assert.Equal(720, Word(big, 1038))
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
+
+        Ui.ClickLabel(2)
+        f.Radio13.PerformClick()
+        Assert.Equal(549760, SaveDisk("track1440.dsk").Length)
+    End Sub
+
+    <Fact>
+    Sub SaveAs_ShrinkTo720IsRefusedWhenFilesFillMoreThan360Blocks()
+        Ui.Reload("full1440.dsk", Ui.PcodeImage("WORK", {New PFile("BIG", 5, 400, {1})}, 1440))
+        Ui.ClickLabel(2)
+        f.Radio7.PerformClick()
+        Assert.Null(SaveDisk("shrunk.dsk"))
+        Assert.Contains(Ui.Messages, Function(m) m.StartsWith("WARNING: There is not enough free space to shrink the disc, please remove 46 blocks"))
+    End Sub
+
+    <Fact>
+    Sub SaveAs_PcodeVolumeWithoutTiHeaderBecomesTiDisk()
+        Dim bare() As Byte = Ui.PcodeImage("BARE", {Text1()})
+        Array.Clear(bare, 0, 256)
+        OpenDisk("bare.dsk", bare)
+        Assert.Equal("Not a TI-disk", f.txtDiskName.Text)
+        Ui.ClickLabel(2)
+        f.Radio12.PerformClick()
+        Dim ti() As Byte = SaveDisk("fromBare.dsk")
+        Assert.Equal(368640, ti.Length)
+        Assert.Equal("DSK", Text.Encoding.ASCII.GetString(ti, 13, 3))
+        Assert.Equal(1440, Word(ti, 10))
+    End Sub
+
+    <Fact>
+    Sub NewDiskDate_SetsTodayInTheDirectoryAndItsCopy()
+        Ui.Reload("dated.dsk", Ui.PcodeImage("WORK", {Text1()}, dup:=True))
+        Ui.ClickLabel(3)
+        Dim today As Integer = ((Date.Now.Year Mod 100) << 9) + (Date.Now.Day << 4) + Date.Now.Month
+        Assert.Equal(today, Word(Disk(), 1044))
+        Assert.Equal(today, Word(Disk(), 3092))
+        Assert.Equal(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,2} {1:MMM yy}", Date.Now.Day, Date.Now), f.TextBox12.Text)
+    End Sub
+
+    <Fact>
+    Sub ViewBlock_ShowsOneBlockAndKeepsTheNumberInRange()
+        Ui.Open("view.dsk", Text1())
+        Ui.ClickLabel(4)
+        Assert.Equal("Diskblocknr: 0 ( = Disksector 0 en 1 )", f.ListBox2.Items(0))
+        Assert.Equal("000000  5449 4449 534B 2020 _ 2020 02D0 0944 534B     TIDISK  _  ...DSK", f.ListBox2.Items(1))
+        Assert.False(f.Label21.Visible)
+
+        Ui.Run("Label22_Click", f.Label22, EventArgs.Empty)
+        Assert.Equal("1", f.TextBox23.Text)
+        Assert.True(f.Label21.Visible)
+        Ui.Run("Label21_Click", f.Label21, EventArgs.Empty)
+        Assert.Equal("0", f.TextBox23.Text)
+
+        f.TextBox23.Text = "9999"
+        Ui.Run("TextBox23_KeyUp", f.TextBox23, New KeyEventArgs(Keys.D9))
+        Assert.Equal("359", f.TextBox23.Text)
+        Assert.False(f.Label22.Visible)
+        f.TextBox23.Text = "3x"
+        Ui.Run("TextBox23_KeyUp", f.TextBox23, New KeyEventArgs(Keys.X))
+        Assert.Equal("359", f.TextBox23.Text)
+        Assert.StartsWith("Diskblocknr: 359", CStr(f.ListBox2.Items(0)))
+    End Sub
+
+    <Fact>
+    Sub ViewSector_OnATiDiskShowsSectors()
+        OpenDisk("tiview.dsk", Ui.TiImage("TIVIEW", New PFile("FILE1", 0, 2, {})))
+        Ui.ClickLabel(4)
+        f.TextBox23.Text = "800"
+        Ui.Run("TextBox23_KeyUp", f.TextBox23, New KeyEventArgs(Keys.D0))
+        Assert.Equal("719", f.TextBox23.Text)
+        Assert.Equal("Disksector: 719", f.ListBox2.Items(0))
+    End Sub
+
+    <Fact>
+    Sub ExploreDirectory_ShowsTheEntriesInHexAndReturns()
+        Ui.Open("explore.dsk", Text1())
+        Ui.ClickLabel(5)
+        Dim rows = Ui.Items(f.ListBox1)
+        Assert.Equal("0000 0006 0000 04W  O R  K         0168 0001 0000 32C1 0000 0000 ", rows(3))
+        Assert.Equal("0006 000A 0003 0AH  E L  L O  . T  E X  T              0200 32C1 ", rows(8))
+        Assert.Equal("Show FDR", f.Label5.Text)
+
+        Ui.Run("ListBox1_MouseHover", f.ListBox1, EventArgs.Empty)
+        Assert.Equal("0006 000A 0003 0A48 454C 4C4F 2E54 4558 5400 0000 0000 0200 32C1 ", Ui.Items(f.ListBox1)(8))
+
+        Ui.ClickLabel(5)
+        Assert.Equal("Explore FDR", f.Label5.Text)
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
+    End Sub
+
+    <Fact>
+    Sub SaveListing_WritesThePcodeAndTiListingsAsText()
+        Ui.Open("listing.dsk", Text1())
+        Dim out As String = Ui.TempFile("short.txt")
+        File.Delete(out)
+        Ui.Answer(out)
+        Ui.ClickLabel(6)
+        Dim text As String = File.ReadAllText(out)
+        Assert.StartsWith("P-code name = WORK  -  TI-name = TIDISK    " & vbCrLf, text)
+        Assert.Contains(" Nr  Name             Size      Date" & vbCrLf & "  1  HELLO.TEXT         4    12 Jan 25" & vbCrLf, text)
+
+        f.CheckBox1.Checked = True
+        out = Ui.TempFile("long.txt")
+        File.Delete(out)
+        Ui.Answer(out)
+        Ui.ClickLabel(6)
+        Assert.Contains("  1  HELLO.TEXT       TEXT    4    12 Jan 25    6    9" & vbCrLf, File.ReadAllText(out))
+
+        OpenDisk("tilist.dsk", Ui.TiImage("TILIST", New PFile("FILE1", 0, 20, {})))
+        out = Ui.TempFile("ti.txt")
+        File.Delete(out)
+        Ui.Answer(out)
+        Ui.ClickLabel(6)
+        text = File.ReadAllText(out)
+        Assert.StartsWith("TI-name = TILIST      720 sectors", text)
+        Assert.Matches("FILE1 .*  34-53" & vbCrLf, text)
     End Sub
 End Class

@@ -2,6 +2,8 @@ Imports System.Text
 Imports WindowsApplication2
 
 Public Class FileTests
+    Inherits FormTest
+
     <Fact>
     Sub SaveText_WritesTheTextAloneWithPcLineEnds()
         Ui.Open("savetext.dsk", New PFile("HELLO.TEXT", 3, 4, Ui.PText("program hello;", "  writeln", "end.")),

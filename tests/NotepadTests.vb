@@ -2,6 +2,8 @@ Imports System.Text
 Imports WindowsApplication2
 
 Public Class NotepadTests
+    Inherits FormTest
+
     Private Shared Function DiskText() As String
         Return Encoding.ASCII.GetString(CType(Ui.GetF("buff"), Byte()))
     End Function

@@ -1,6 +1,8 @@
 Imports WindowsApplication2
 
 Public Class StartTests
+    Inherits FormTest
+
     <Fact>
     Sub Start_NamesTheMenuAndEnablesOnlyOpenAndNewDisks()
         Dim f As Form1 = Ui.Form()
@@ -17,14 +19,11 @@ Public Class StartTests
     <Fact>
     Sub Reload_ReadsTheOpenedFileAgainAndListsItsFiles()
         Dim f As Form1 = Ui.Form()
-        Dim img As String = Ui.TempFile("reload.dsk")
-        File.WriteAllBytes(img, Ui.PcodeImage("WORK", New PFile("SYSTEM.PASCAL", 2, 4, Ui.Bytes("code")), New PFile("NOTES.TEXT", 3, 4, New Byte(2047) {})))
-        Ui.SetF("geopendfile", img)
-        Ui.ClickLabel(15)
+        Ui.Open("reload.dsk", New PFile("SYSTEM.PASCAL", 2, 4, Ui.Bytes("code")), New PFile("NOTES.TEXT", 3, 4, New Byte(2047) {}))
         Dim rows = Ui.Items(f.ListBox1)
         Assert.Contains(rows, Function(s) s.Contains("SYSTEM.PASCAL"))
         Assert.Contains(rows, Function(s) s.Contains("NOTES.TEXT"))
         Assert.Equal("WORK", f.TextBox2.Text)
-        Assert.Equal(img, f.txt_filenaam.Text)
+        Assert.Equal(Ui.TempFile("reload.dsk"), f.txt_filenaam.Text)
     End Sub
 End Class

@@ -57,7 +57,8 @@ Module Ui
 
     Function Run(name As String, ParamArray args() As Object) As Object
         Dim f As Form1 = Form()
-        Dim m As MethodInfo = GetType(Form1).GetMethods(Flags).First(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
+        Dim m As MethodInfo = GetType(Form1).GetMethods(Flags).First(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length AndAlso
+            x.GetParameters().Zip(args, Function(p, a) a Is Nothing OrElse p.ParameterType.IsInstanceOfType(a)).All(Function(ok) ok))
         Try
             Return m.Invoke(f, args)
         Catch ex As TargetInvocationException
@@ -71,6 +72,18 @@ Module Ui
 
     Sub SetF(name As String, value As Object)
         GetType(Form1).GetField(name, Flags).SetValue(Form(), value)
+    End Sub
+
+    ''' <summary>
+    ''' Drops what an earlier test left pending (unsaved changes, open panels, explore mode,
+    ''' long listing), as if the user had saved and closed the panels.
+    ''' </summary>
+    Sub Settle()
+        For Each flag In {"dsk_change", "dsk_change1", "sluiten", "NwPc", "NwTi", "Explore", "move1", "Lbl_Mouse"}
+            SetF(flag, False)
+        Next
+        Form().CheckBox1.Checked = False
+        Run("mkHide")
     End Sub
 
     ''' <summary>Clicks menu label n the way a mouse button coming up on it does.</summary>
@@ -90,33 +103,62 @@ Module Ui
     End Function
 
     ''' <summary>
-    ''' A 720-sector TI sector image holding a P-code volume (directory at byte 1024, no
-    ''' duplicate) with the given files laid one after another from block 6.
+    ''' A TI sector image of <paramref name="sectors"/> sectors holding a P-code volume (directory
+    ''' at byte 1024, its copy at 3072 with <paramref name="dup"/>) with the files laid one after
+    ''' another from the first free block, each after its Gap of empty blocks.
     ''' </summary>
-    Function PcodeImage(volume As String, ParamArray files() As PFile) As Byte()
-        Dim b(184319) As Byte
-        Dim head As String = "TIDISK    "
-        For i = 0 To 9 : b(i) = CByte(AscW(head(i))) : Next
-        b(10) = 2 : b(11) = 208 : b(12) = 9 : b(13) = 68 : b(14) = 83 : b(15) = 75 : b(16) = 32 : b(17) = 40 : b(18) = 2 : b(19) = 1
-        b(1027) = 6
+    Function PcodeImage(volume As String, files() As PFile, Optional sectors As Integer = 720, Optional dup As Boolean = False) As Byte()
+        Dim b(sectors * 256 - 1) As Byte
+        TiHeader(b, "TIDISK", sectors)
+        Dim blk As Integer = If(dup, 10, 6)
+        b(1027) = CByte(blk)
         PutName(b, 1030, volume)
-        b(1038) = 1 : b(1039) = 104
+        PutWord(b, 1038, sectors \ 2)
         b(1041) = CByte(files.Length)
         b(1044) = 50 : b(1045) = 193
-        Dim blk As Integer = 6
         For n = 0 To files.Length - 1
             Dim e As Integer = 1024 + (n + 1) * 26
             Dim f As PFile = files(n)
-            b(e) = 0 : b(e + 1) = CByte(blk)
-            b(e + 2) = 0 : b(e + 3) = CByte(blk + f.Blocks)
+            blk += f.Gap
+            PutWord(b, e, blk) : PutWord(b, e + 2, blk + f.Blocks)
             b(e + 5) = f.Kind
             PutName(b, e + 6, f.Name)
             b(e + 22) = 2 : b(e + 24) = 50 : b(e + 25) = 193
             Array.Copy(f.Data, 0, b, blk * 512, f.Data.Length)
             blk += f.Blocks
         Next
+        If dup Then Array.Copy(b, 1024, b, 3072, 26 * (files.Length + 1))
         Return b
     End Function
+
+    ''' <summary>A 720-sector TI disk whose files have their FDR from sector 2 and data from 34 on.</summary>
+    Function TiImage(name As String, ParamArray files() As PFile) As Byte()
+        Dim b(184319) As Byte
+        TiHeader(b, name, 720)
+        Dim data As Integer = 34
+        For n = 0 To files.Length - 1
+            PutWord(b, 256 + n * 2, 2 + n)
+            Dim fdr As Integer = (2 + n) * 256
+            For i = 0 To 9 : b(fdr + i) = CByte(AscW((files(n).Name & "          ")(i))) : Next
+            b(fdr + 12) = files(n).Kind
+            PutWord(b, fdr + 14, files(n).Blocks)
+            Dim last As Integer = files(n).Blocks - 1
+            b(fdr + 28) = CByte(data And 255) : b(fdr + 29) = CByte((data >> 8) Or ((last And 15) << 4)) : b(fdr + 30) = CByte(last >> 4)
+            data += files(n).Blocks
+        Next
+        Return b
+    End Function
+
+    Private Sub TiHeader(b() As Byte, name As String, sectors As Integer)
+        For i = 0 To 9 : b(i) = CByte(AscW((name & "          ")(i))) : Next
+        PutWord(b, 10, sectors)
+        b(12) = CByte(If(sectors > 720, 18, 9)) : b(13) = 68 : b(14) = 83 : b(15) = 75 : b(16) = 32 : b(17) = 40
+        b(18) = 2 : b(19) = CByte(If(sectors > 720, 2, 1))
+    End Sub
+
+    Sub PutWord(b() As Byte, at As Integer, w As Integer)
+        b(at) = CByte(w >> 8) : b(at + 1) = CByte(w And 255)
+    End Sub
 
     Private Sub PutName(b() As Byte, at As Integer, name As String)
         b(at) = CByte(name.Length)
@@ -134,10 +176,15 @@ Module Ui
         f.ListBox3.SelectedIndex = item
     End Sub
 
-    ''' <summary>Writes a P-code image with these files and reloads it as job 3 does.</summary>
+    ''' <summary>Writes a P-code image with these files and reloads it.</summary>
     Sub Open(name As String, ParamArray files() As PFile)
+        Reload(name, PcodeImage("WORK", files))
+    End Sub
+
+    ''' <summary>Writes the image as if opened before and clicks Reload (job 3).</summary>
+    Sub Reload(name As String, image() As Byte)
         Dim img As String = TempFile(name)
-        File.WriteAllBytes(img, PcodeImage("WORK", files))
+        File.WriteAllBytes(img, image)
         SetF("geopendfile", img)
         ClickLabel(15)
     End Sub
@@ -175,8 +222,16 @@ Module Ui
     End Function
 End Module
 
+''' <summary>Each test starts from a settled main window.</summary>
+Public MustInherit Class FormTest
+    Sub New()
+        Ui.Settle()
+    End Sub
+End Class
+
+''' <summary>A file for the test images: Blocks are sectors on a TI disk, Kind its status byte there.</summary>
 Public Class PFile
-    Public Name As String, Kind As Byte, Blocks As Integer, Data As Byte()
+    Public Name As String, Kind As Byte, Blocks As Integer, Data As Byte(), Gap As Integer
     Sub New(name As String, kind As Byte, blocks As Integer, data As Byte())
         Me.Name = name : Me.Kind = kind : Me.Blocks = blocks : Me.Data = data
     End Sub
