@@ -447,6 +447,7 @@ Partial Public Class Form1
             End If
 
             addspace(1)
+            putWord(1026, 10) ' before the copy, so the copy carries it too
             ' Copies the 2048-byte directory area at 1024 into 3072 to 5119.
             For x = 1024 To 1023 + 2048
                 buff(x + 2048) = buff(x)

@@ -228,4 +228,154 @@ Public Class DiskTests
         Assert.StartsWith("TI-name = TILIST      720 sectors", text)
         Assert.Matches("FILE1 .*  34-53" & vbCrLf, text)
     End Sub
+
+    <Fact>
+    Sub DuplicateDirectory_IsMadeAtBlock6AndDroppedAgain()
+        Ui.Open("dup.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")))
+        Ui.Run("Label10_Click", f.Label10, EventArgs.Empty)
+        Ui.ClickLabel(10)
+        Assert.Equal(10, Word(Disk(), 1026))
+        Assert.Equal(10, Word(Disk(), 1050))
+        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Disk(), 10 * 512, 5))
+        Assert.Equal(Disk().Skip(1024).Take(52), Disk().Skip(3072).Take(52))
+        Assert.Equal("Remove Dupl. Dir.", f.Label10.Text)
+
+        Ui.Run("Label10_Click", f.Label10, EventArgs.Empty)
+        Ui.ClickLabel(10)
+        Assert.Equal(6, Word(Disk(), 1026))
+        Assert.Equal(6, Word(Disk(), 1050))
+        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Disk(), 6 * 512, 5))
+        Assert.Equal("Make Dupl. Dir.", f.Label10.Text)
+    End Sub
+
+    <Fact>
+    Sub Crunch_ClosesTheGapsBetweenFiles()
+        Ui.Open("gaps.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("A2", 5, 2, Ui.Bytes("SECOND")) With {.Gap = 3})
+        Assert.True(f.Label11.Enabled)
+        Ui.ClickLabel(11)
+        Assert.Equal({7, 9}, {Word(Disk(), 1076), Word(Disk(), 1078)})
+        Assert.Equal("SECOND", Text.Encoding.ASCII.GetString(Disk(), 7 * 512, 6))
+        Assert.Equal(2, Ui.Items(f.ListBox1).Where(Function(r) r.Contains("EMPTY") OrElse r.Contains(" A2 ")).Count())
+        Assert.False(f.Label11.Enabled)
+    End Sub
+
+    <Fact>
+    Sub NewPcodeDisk_CreatesSavesAndOpensAnEmptyVolume()
+        Ui.ClickLabel(12)
+        Assert.Equal("Create a P-Code disk in a new TI-disk", f.Lbl_create.Text)
+        Ui.Run("TextBox3_MouseDown", f.TextBox3, Nothing)
+        f.TextBox3.Text = "my disk"
+        Ui.Run("TextBox4_MouseDown", f.TextBox4, Nothing)
+        f.TextBox4.Text = "work"
+        Dim out As String = Ui.TempFile("newpcode.dsk")
+        File.Delete(out)
+        Ui.Answer(out)
+        f.Button2.PerformClick()
+        Dim img() As Byte = File.ReadAllBytes(out)
+        Assert.Equal(184320, img.Length)
+        Assert.Equal("MYDISK    DSK", Text.Encoding.ASCII.GetString(img, 0, 10) & Text.Encoding.ASCII.GetString(img, 13, 3))
+        Assert.Equal({"WORK", "360", "0"}, {f.TextBox2.Text, f.TextBox8.Text, f.TextBox11.Text})
+        Assert.Equal(out, f.txt_filenaam.Text)
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("EMPTY"))
+        Assert.False(f.PictureBox1.Visible)
+    End Sub
+
+    <Fact>
+    Sub NewTiDisk_CreatesSavesAndOpensAnEmptyTiDisk()
+        Ui.ClickLabel(14)
+        Assert.Equal("Create a new TI-disk", f.Lbl_create.Text)
+        Ui.Run("TextBox3_MouseDown", f.TextBox3, Nothing)
+        f.TextBox3.Text = "games"
+        f.Radio1.Checked = True
+        Ui.Run("RadioButton", f.Radio1, EventArgs.Empty)
+        Dim out As String = Ui.TempFile("newti.dsk")
+        File.Delete(out)
+        Ui.Answer(out)
+        f.Button2.PerformClick()
+        Dim img() As Byte = File.ReadAllBytes(out)
+        Assert.Equal(92160, img.Length)
+        Assert.Equal("GAMES     ", Text.Encoding.ASCII.GetString(img, 0, 10))
+        Assert.Equal(360, Word(img, 10))
+        Assert.Equal("View sector", f.Label4.Text)
+        Assert.Equal("GAMES     ", f.txtDiskName.Text)
+    End Sub
+
+    <Fact>
+    Sub ShowTiDirectory_ListsSizesTypesAndSectorChains()
+        OpenDisk("tidir.dsk", Ui.TiImage("TIDIR", New PFile("PROG1", 1, 10, {}), New PFile("NOTES", 128 + 8, 3, {})))
+        Ui.ClickLabel(13)
+        Dim rows = Ui.Items(f.ListBox1)
+        Assert.Equal("Name         Size  Type      Pr  FDR  Data in sectors", rows(0))
+        Assert.Matches("^PROG1 +11 +Progr +2 +34-43$", rows(3))
+        Assert.Matches("^NOTES +4 +di/va +0 +Pr +3 +44-46$", rows(4))
+        Assert.Equal("Show FDR", f.Label5.Text)
+    End Sub
+
+    <Fact>
+    Sub ListingViews_LongListingContentAndText()
+        Ui.Open("views.dsk", Text1(), New PFile("A1", 5, 1, Ui.Bytes("FIRST")))
+        f.CheckBox1.Checked = True
+        Assert.Equal(" Nr  Name             Kind  Size      Date   Start End", f.Label54.Text)
+        Assert.Equal("  2  A1               DATA    1    12 Jan 25   10   10", Ui.Items(f.ListBox1)(1))
+
+        f.ListBox1.SelectedIndex = 1
+        f.CheckBox2.Checked = True
+        Assert.True(f.ListBox2.Visible)
+        Assert.Equal("Diskblocknr: 10  Filebloknr: 0", f.ListBox2.Items(0))
+        Assert.Equal("001400  4649 5253 5400 0000 _ 0000 0000 0000 0000     FIRST..._........", f.ListBox2.Items(1))
+
+        f.ListBox1.SelectedIndex = 0
+        f.CheckBox3.Checked = True
+        Assert.Equal({"program hello;", "end."}, Ui.Items(f.ListBox2).Take(2))
+
+        Ui.Run("ListBox2_DoubleClick", f.ListBox2, EventArgs.Empty)
+        Assert.False(f.ListBox2.Visible)
+        Assert.False(f.CheckBox2.Checked)
+    End Sub
+
+    <Fact>
+    Sub NamesTyped_AreWrittenIntoTheImage()
+        Ui.Open("names.dsk", Text1())
+        Ui.Run("txtDiskName_MouseDown", f.txtDiskName, Nothing)
+        f.txtDiskName.Text = "ti disk"
+        Assert.Equal("TIDISK", f.txtDiskName.Text)
+        Assert.Equal("TIDISK    ", Text.Encoding.ASCII.GetString(Disk(), 0, 10))
+        Ui.Run("TextBox2_MouseDown", f.TextBox2, Nothing)
+        f.TextBox2.Text = "vol two"
+        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Disk(), 1031, Disk()(1030)))
+        Ui.Run("TextBox2_LostFocus", f.TextBox2, EventArgs.Empty)
+        f.TextBox2.Text = "shown"
+        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Disk(), 1031, Disk()(1030)))
+    End Sub
+
+    <Fact>
+    Sub UnsavedChanges_ComeFirstThenSaveOrDiscardGoesOn()
+        Ui.Open("guard.dsk", Text1())
+        Ui.ClickLabel(3) ' a change
+        Ui.ClickLabel(0)
+        Assert.Equal("Current disk has been changed", f.Lbl_create.Text)
+        Assert.True(f.Button5.Visible AndAlso f.Button6.Visible)
+        Dim other As String = Ui.TempFile("other.dsk")
+        File.WriteAllBytes(other, Ui.PcodeImage("OTHER", {}))
+        Ui.Answer(other)
+        f.Button6.PerformClick()
+        Assert.Equal("OTHER", f.TextBox2.Text)
+
+        Ui.ClickLabel(3)
+        Ui.ClickLabel(12)
+        Assert.Equal("Current disk has been changed", f.Lbl_create.Text)
+        Dim out As String = Ui.TempFile("guarded.dsk")
+        File.Delete(out)
+        Ui.Answer(out)
+        f.Button5.PerformClick()
+        Assert.Equal(Word(Disk(), 1044), Word(File.ReadAllBytes(out), 1044))
+        Assert.Equal("Create a P-Code disk in a new TI-disk", f.Lbl_create.Text)
+        Assert.True(f.PictureBox1.Visible)
+
+        Ui.ClickLabel(3)
+        Dim closing As New FormClosingEventArgs(CloseReason.UserClosing, False)
+        Ui.Run("Form1_FormClosing", f, closing)
+        Assert.True(closing.Cancel)
+        Assert.Equal("Current disk has been changed", f.Lbl_create.Text)
+    End Sub
 End Class
