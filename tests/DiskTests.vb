@@ -9,14 +9,6 @@ Public Class DiskTests
         Return New PFile("HELLO.TEXT", 3, 4, Ui.PText("program hello;", "end."))
     End Function
 
-    Private Shared Function Disk() As Byte()
-        Return CType(Ui.GetF("buff"), Byte())
-    End Function
-
-    Private Shared Function Word(b() As Byte, at As Integer) As Integer
-        Return b(at) * 256 + b(at + 1)
-    End Function
-
     ''' <summary>Opens <paramref name="image"/> through Open disk and its file dialog.</summary>
     Private Shared Sub OpenDisk(name As String, image() As Byte)
         Dim img As String = Ui.TempFile(name)
@@ -108,8 +100,8 @@ Public Class DiskTests
         f.Radio9.PerformClick()
         Dim big() As Byte = SaveDisk("sector1440.dsk")
         Assert.Equal(368640, big.Length)
-        Assert.Equal(1440, Word(big, 10))
-        Assert.Equal(720, Word(big, 1038))
+        Assert.Equal(1440, Ui.Word(big, 10))
+        Assert.Equal(720, Ui.Word(big, 1038))
         Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
 
         Ui.ClickLabel(2)
@@ -137,7 +129,7 @@ Public Class DiskTests
         Dim ti() As Byte = SaveDisk("fromBare.dsk")
         Assert.Equal(368640, ti.Length)
         Assert.Equal("DSK", Text.Encoding.ASCII.GetString(ti, 13, 3))
-        Assert.Equal(1440, Word(ti, 10))
+        Assert.Equal(1440, Ui.Word(ti, 10))
     End Sub
 
     <Fact>
@@ -145,8 +137,8 @@ Public Class DiskTests
         Ui.Reload("dated.dsk", Ui.PcodeImage("WORK", {Text1()}, dup:=True))
         Ui.ClickLabel(3)
         Dim today As Integer = ((Date.Now.Year Mod 100) << 9) + (Date.Now.Day << 4) + Date.Now.Month
-        Assert.Equal(today, Word(Disk(), 1044))
-        Assert.Equal(today, Word(Disk(), 3092))
+        Assert.Equal(today, Ui.Word(Ui.Disk(), 1044))
+        Assert.Equal(today, Ui.Word(Ui.Disk(), 3092))
         Assert.Equal(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,2} {1:MMM yy}", Date.Now.Day, Date.Now), f.TextBox12.Text)
     End Sub
 
@@ -234,17 +226,17 @@ Public Class DiskTests
         Ui.Open("dup.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")))
         Ui.Run("Label10_Click", f.Label10, EventArgs.Empty)
         Ui.ClickLabel(10)
-        Assert.Equal(10, Word(Disk(), 1026))
-        Assert.Equal(10, Word(Disk(), 1050))
-        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Disk(), 10 * 512, 5))
-        Assert.Equal(Disk().Skip(1024).Take(52), Disk().Skip(3072).Take(52))
+        Assert.Equal(10, Ui.Word(Ui.Disk(), 1026))
+        Assert.Equal(10, Ui.Word(Ui.Disk(), 1050))
+        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Ui.Disk(), 10 * 512, 5))
+        Assert.Equal(Ui.Disk().Skip(1024).Take(52), Ui.Disk().Skip(3072).Take(52))
         Assert.Equal("Remove Dupl. Dir.", f.Label10.Text)
 
         Ui.Run("Label10_Click", f.Label10, EventArgs.Empty)
         Ui.ClickLabel(10)
-        Assert.Equal(6, Word(Disk(), 1026))
-        Assert.Equal(6, Word(Disk(), 1050))
-        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Disk(), 6 * 512, 5))
+        Assert.Equal(6, Ui.Word(Ui.Disk(), 1026))
+        Assert.Equal(6, Ui.Word(Ui.Disk(), 1050))
+        Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Ui.Disk(), 6 * 512, 5))
         Assert.Equal("Make Dupl. Dir.", f.Label10.Text)
     End Sub
 
@@ -253,8 +245,8 @@ Public Class DiskTests
         Ui.Open("gaps.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("A2", 5, 2, Ui.Bytes("SECOND")) With {.Gap = 3})
         Assert.True(f.Label11.Enabled)
         Ui.ClickLabel(11)
-        Assert.Equal({7, 9}, {Word(Disk(), 1076), Word(Disk(), 1078)})
-        Assert.Equal("SECOND", Text.Encoding.ASCII.GetString(Disk(), 7 * 512, 6))
+        Assert.Equal({7, 9}, {Ui.Word(Ui.Disk(), 1076), Ui.Word(Ui.Disk(), 1078)})
+        Assert.Equal("SECOND", Text.Encoding.ASCII.GetString(Ui.Disk(), 7 * 512, 6))
         Assert.Equal(2, Ui.Items(f.ListBox1).Where(Function(r) r.Contains("EMPTY") OrElse r.Contains(" A2 ")).Count())
         Assert.False(f.Label11.Enabled)
     End Sub
@@ -295,7 +287,7 @@ Public Class DiskTests
         Dim img() As Byte = File.ReadAllBytes(out)
         Assert.Equal(92160, img.Length)
         Assert.Equal("GAMES     ", Text.Encoding.ASCII.GetString(img, 0, 10))
-        Assert.Equal(360, Word(img, 10))
+        Assert.Equal(360, Ui.Word(img, 10))
         Assert.Equal("View sector", f.Label4.Text)
         Assert.Equal("GAMES     ", f.txtDiskName.Text)
     End Sub
@@ -339,13 +331,13 @@ Public Class DiskTests
         Ui.Run("txtDiskName_MouseDown", f.txtDiskName, Nothing)
         f.txtDiskName.Text = "ti disk"
         Assert.Equal("TIDISK", f.txtDiskName.Text)
-        Assert.Equal("TIDISK    ", Text.Encoding.ASCII.GetString(Disk(), 0, 10))
+        Assert.Equal("TIDISK    ", Text.Encoding.ASCII.GetString(Ui.Disk(), 0, 10))
         Ui.Run("TextBox2_MouseDown", f.TextBox2, Nothing)
         f.TextBox2.Text = "vol two"
-        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Disk(), 1031, Disk()(1030)))
+        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Ui.Disk(), 1031, Ui.Disk()(1030)))
         Ui.Run("TextBox2_LostFocus", f.TextBox2, EventArgs.Empty)
         f.TextBox2.Text = "shown"
-        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Disk(), 1031, Disk()(1030)))
+        Assert.Equal("VOLTWO", Text.Encoding.ASCII.GetString(Ui.Disk(), 1031, Ui.Disk()(1030)))
     End Sub
 
     <Fact>
@@ -368,7 +360,7 @@ Public Class DiskTests
         File.Delete(out)
         Ui.Answer(out)
         f.Button5.PerformClick()
-        Assert.Equal(Word(Disk(), 1044), Word(File.ReadAllBytes(out), 1044))
+        Assert.Equal(Ui.Word(Ui.Disk(), 1044), Ui.Word(File.ReadAllBytes(out), 1044))
         Assert.Equal("Create a P-Code disk in a new TI-disk", f.Lbl_create.Text)
         Assert.True(f.PictureBox1.Visible)
 

@@ -5,7 +5,7 @@ Public Class NotepadTests
     Inherits FormTest
 
     Private Shared Function DiskText() As String
-        Return Encoding.ASCII.GetString(CType(Ui.GetF("buff"), Byte()))
+        Return Encoding.ASCII.GetString(Ui.Disk())
     End Function
 
     <Fact>

@@ -217,6 +217,25 @@ Module Ui
         Environment.SetEnvironmentVariable("VISUAL", editor)
     End Sub
 
+    ''' <summary>The disk image in memory.</summary>
+    Function Disk() As Byte()
+        Return CType(GetF("buff"), Byte())
+    End Function
+
+    Function Word(b() As Byte, at As Integer) As Integer
+        Return b(at) * 256 + b(at + 1)
+    End Function
+
+    ''' <summary>First block, end block and kind of the directory entry named so, or Nothing.</summary>
+    Function Entry(name As String) As Integer()
+        Dim b() As Byte = Disk()
+        For n = 1 To Word(b, 1040)
+            Dim e As Integer = 1024 + n * 26
+            If System.Text.Encoding.ASCII.GetString(b, e + 7, b(e + 6)) = name Then Return {Word(b, e), Word(b, e + 2), b(e + 5)}
+        Next
+        Return Nothing
+    End Function
+
     Function Bytes(s As String) As Byte()
         Return System.Text.Encoding.ASCII.GetBytes(s)
     End Function
