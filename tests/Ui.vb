@@ -47,8 +47,8 @@ Module Ui
         Next
         For Each dlg As FileDialog In {Form().OpenFileDialog1, Form().SaveFileDialog1}
             Dim box = CType(GetType(CommonDialog).GetField("form", Flags).GetValue(dlg), Form)
-            If box IsNot Nothing AndAlso box.Visible AndAlso answers.Count > 0 Then
-                Dim name As String = answers.Dequeue()
+            If box IsNot Nothing AndAlso box.Visible Then
+                Dim name As String = If(answers.Count > 0, answers.Dequeue(), Nothing) ' none asked for: Cancel
                 If name IsNot Nothing Then GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(dlg).Text = name
                 CType(GetType(FileDialog).GetField(If(name Is Nothing, "cancelButton", "openSaveButton"), Flags).GetValue(dlg), Button).PerformClick()
             End If
@@ -84,6 +84,7 @@ Module Ui
         Next
         Form().CheckBox1.Checked = False
         Run("mkHide")
+        Answer()
     End Sub
 
     ''' <summary>Clicks menu label n the way a mouse button coming up on it does.</summary>
