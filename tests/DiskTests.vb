@@ -11,17 +11,12 @@ Public Class DiskTests
 
     ''' <summary>Opens <paramref name="image"/> through Open disk and its file dialog.</summary>
     Private Shared Sub OpenDisk(name As String, image() As Byte)
-        Dim img As String = Ui.TempFile(name)
-        File.WriteAllBytes(img, image)
-        Ui.Answer(img)
-        Ui.ClickLabel(0)
+        Ui.ClickWithFile(0, name, image)
     End Sub
 
     ''' <summary>Save disk to a new file, answering its dialog; returns the file's bytes.</summary>
     Private Shared Function SaveDisk(name As String) As Byte()
-        Dim out As String = Ui.TempFile(name)
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew(name)
         Ui.ClickLabel(1)
         Return If(File.Exists(out), File.ReadAllBytes(out), Nothing)
     End Function
@@ -196,25 +191,19 @@ Public Class DiskTests
     <Fact>
     Sub SaveListing_WritesThePcodeAndTiListingsAsText()
         Ui.Open("listing.dsk", Text1())
-        Dim out As String = Ui.TempFile("short.txt")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("short.txt")
         Ui.ClickLabel(6)
         Dim text As String = File.ReadAllText(out)
         Assert.StartsWith("P-code name = WORK  -  TI-name = TIDISK    " & vbCrLf, text)
         Assert.Contains(" Nr  Name             Size      Date" & vbCrLf & "  1  HELLO.TEXT         4    12 Jan 25" & vbCrLf, text)
 
         f.CheckBox1.Checked = True
-        out = Ui.TempFile("long.txt")
-        File.Delete(out)
-        Ui.Answer(out)
+        out = Ui.AnswerNew("long.txt")
         Ui.ClickLabel(6)
         Assert.Contains("  1  HELLO.TEXT       TEXT    4    12 Jan 25    6    9" & vbCrLf, File.ReadAllText(out))
 
         OpenDisk("tilist.dsk", Ui.TiImage("TILIST", New PFile("FILE1", 0, 20, {})))
-        out = Ui.TempFile("ti.txt")
-        File.Delete(out)
-        Ui.Answer(out)
+        out = Ui.AnswerNew("ti.txt")
         Ui.ClickLabel(6)
         text = File.ReadAllText(out)
         Assert.StartsWith("TI-name = TILIST      720 sectors", text)
@@ -259,9 +248,7 @@ Public Class DiskTests
         f.TextBox3.Text = "my disk"
         Ui.Run("TextBox4_MouseDown", f.TextBox4, Nothing)
         f.TextBox4.Text = "work"
-        Dim out As String = Ui.TempFile("newpcode.dsk")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("newpcode.dsk")
         f.Button2.PerformClick()
         Dim img() As Byte = File.ReadAllBytes(out)
         Assert.Equal(184320, img.Length)
@@ -280,9 +267,7 @@ Public Class DiskTests
         f.TextBox3.Text = "games"
         f.Radio1.Checked = True
         Ui.Run("RadioButton", f.Radio1, EventArgs.Empty)
-        Dim out As String = Ui.TempFile("newti.dsk")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("newti.dsk")
         f.Button2.PerformClick()
         Dim img() As Byte = File.ReadAllBytes(out)
         Assert.Equal(92160, img.Length)
@@ -356,9 +341,7 @@ Public Class DiskTests
         Ui.ClickLabel(3)
         Ui.ClickLabel(12)
         Assert.Equal("Current disk has been changed", f.Lbl_create.Text)
-        Dim out As String = Ui.TempFile("guarded.dsk")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("guarded.dsk")
         f.Button5.PerformClick()
         Assert.Equal(Ui.Word(Ui.Disk(), 1044), Ui.Word(File.ReadAllBytes(out), 1044))
         Assert.Equal("Create a P-Code disk in a new TI-disk", f.Lbl_create.Text)

@@ -10,14 +10,6 @@ Public Class FileTests
         Return Encoding.ASCII.GetString(Ui.Disk(), at, count)
     End Function
 
-    ''' <summary>Writes a Windows file and brings it in through label n and its file dialog.</summary>
-    Private Shared Sub Import(n As Integer, name As String, content() As Byte)
-        Dim path As String = Ui.TempFile(name)
-        File.WriteAllBytes(path, content)
-        Ui.Answer(path)
-        Ui.ClickLabel(n)
-    End Sub
-
     ''' <summary>The file's blocks after the two header blocks of a TEXT file, as text.</summary>
     Private Shared Function TextBlocks(name As String) As String
         Dim e() As Integer = Ui.Entry(name)
@@ -28,9 +20,7 @@ Public Class FileTests
     Sub SaveText_WritesTheTextAloneWithPcLineEnds()
         Ui.Open("savetext.dsk", New PFile("HELLO.TEXT", 3, 4, Ui.PText("program hello;", "  writeln", "end.")),
                 New PFile("A1", 5, 1, Ui.Bytes("ABC")))
-        Dim out As String = Ui.TempFile("hello.txt")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("hello.txt")
         Ui.FileMenu(0, 4)
         Assert.Equal("program hello;" & vbCrLf & "  writeln" & vbCrLf & "end." & vbCrLf, File.ReadAllText(out))
     End Sub
@@ -49,9 +39,7 @@ Public Class FileTests
         Dim code(1023) As Byte
         Array.Copy(Ui.Bytes("CODE"), code, 4)
         Ui.Open("pcodeout.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("X.CODE", 2, 2, code))
-        Dim out As String = Ui.TempFile("x.code")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("x.code")
         Ui.FileMenu(1, 3)
         Dim saved() As Byte = File.ReadAllBytes(out)
         Assert.Equal(1024 + 24, saved.Length)
@@ -71,7 +59,7 @@ Public Class FileTests
         Ui.Open("pcodebad.dsk", New PFile("B1", 5, 3, Ui.Bytes("OTHER")))
         Dim junk(599) As Byte
         For i = 0 To junk.Length - 1 : junk(i) = 255 : Next
-        Import(7, "junk.code", junk)
+        Ui.ClickWithFile(7, "junk.code", junk)
         Assert.Equal({"last 26 byte of the file must be the old directory entery"}, Ui.Messages)
         Assert.Equal(1, Ui.Word(Ui.Disk(), 1040))
     End Sub
@@ -79,14 +67,14 @@ Public Class FileTests
     <Fact>
     Sub GetText_AddsTheTextInPcodeFormatUnderAFreeName()
         Ui.Open("gettext.dsk", New PFile("NOTES.TEXT", 3, 4, Ui.PText("old")))
-        Import(8, "notes.txt", Ui.Bytes("Hello" & vbCrLf & vbTab & "indented" & vbCrLf & "   three" & vbCrLf & vbCrLf & "end"))
+        Ui.ClickWithFile(8, "notes.txt", Ui.Bytes("Hello" & vbCrLf & vbTab & "indented" & vbCrLf & "   three" & vbCrLf & vbCrLf & "end"))
         Dim e() As Integer = Ui.Entry("NOTES01.TEXT")
         Assert.Equal({10, 14, 3}, e)
         Assert.Equal(ChrW(16) & " Hello" & vbCr & ChrW(16) & """indented" & vbCr & ChrW(16) & "#three" & vbCr & vbCr & ChrW(16) & " end" & vbCr & ChrW(0),
                      TextBlocks("NOTES01.TEXT").Substring(0, 35))
         Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("NOTES01.TEXT"))
 
-        Import(8, "big.txt", Ui.Bytes(New String("x"c, 10001)))
+        Ui.ClickWithFile(8, "big.txt", Ui.Bytes(New String("x"c, 10001)))
         Assert.Equal({"file too big"}, Ui.Messages)
         Assert.Null(Ui.Entry("BIG.TEXT"))
     End Sub
@@ -96,7 +84,7 @@ Public Class FileTests
         Ui.Open("pages.dsk")
         Dim lines = Enumerable.Range(1, 40).Select(Function(n) "line " & n.ToString("00") & New String("."c, 24)).ToList()
         lines.Add(New String("w"c, 100) & "TAIL")
-        Import(8, "pages.txt", Ui.Bytes(String.Join(vbCrLf, lines) & vbCrLf))
+        Ui.ClickWithFile(8, "pages.txt", Ui.Bytes(String.Join(vbCrLf, lines) & vbCrLf))
         Assert.Equal({6, 12, 3}, Ui.Entry("PAGES.TEXT")) ' header and two pages
         Dim text As String = TextBlocks("PAGES.TEXT")
         Dim firstPage As String = text.Substring(0, 1024).TrimEnd(ChrW(0))
@@ -105,9 +93,7 @@ Public Class FileTests
         Assert.Contains(ChrW(16) & " " & New String("w"c, 79) & vbCr, text)
         Assert.DoesNotContain("TAIL", text)
 
-        Dim out As String = Ui.TempFile("pages.out")
-        File.Delete(out)
-        Ui.Answer(out)
+        Dim out As String = Ui.AnswerNew("pages.out")
         Ui.FileMenu(0, 4)
         lines(40) = New String("w"c, 79)
         Assert.Equal(String.Join(vbCrLf, lines) & vbCrLf, File.ReadAllText(out))
@@ -116,7 +102,7 @@ Public Class FileTests
     <Fact>
     Sub GetData_AddsTheFileWithItsEscapesTurnedIntoBytes()
         Ui.Open("getdata.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")))
-        Import(9, "bin.dat", Ui.Bytes("AB[7]C[200][42]D[x]yz" & vbCrLf))
+        Ui.ClickWithFile(9, "bin.dat", Ui.Bytes("AB[7]C[200][42]D[x]yz" & vbCrLf))
         Assert.Equal({7, 8, 5}, Ui.Entry("BIN"))
         Assert.Equal("AB" & ChrW(7) & "C" & ChrW(200) & "*D[x]yz" & ChrW(0), Encoding.GetEncoding(28591).GetString(Ui.Disk(), 7 * 512, 13))
 
@@ -162,12 +148,12 @@ Public Class FileTests
     <Fact>
     Sub CheckSize_RefusesTooManyFilesAndTooLittleSpace()
         Ui.Open("full.dsk", Enumerable.Range(1, 78).Select(Function(n) New PFile("F" & n, 5, 1, {1})).ToArray())
-        Import(8, "more.txt", Ui.Bytes("x"))
+        Ui.ClickWithFile(8, "more.txt", Ui.Bytes("x"))
         Assert.Equal({"too much files at disk"}, Ui.Messages)
         Assert.Null(Ui.Entry("MORE.TEXT"))
 
         Ui.Open("nospace.dsk", New PFile("BIG", 5, 352, {1}))
-        Import(8, "more.txt", Ui.Bytes("x"))
+        Ui.ClickWithFile(8, "more.txt", Ui.Bytes("x"))
         Assert.Equal({"not enough free space at disk"}, Ui.Messages)
         Assert.Null(Ui.Entry("MORE.TEXT"))
     End Sub

@@ -38,6 +38,22 @@ Module Ui
         answerer.Stop() : answerer.Start() ' its ticks come in the modal loops of this thread
     End Sub
 
+    ''' <summary>Writes a file and clicks label n, whose file dialog is answered with it.</summary>
+    Sub ClickWithFile(n As Integer, name As String, content() As Byte)
+        Dim path As String = TempFile(name)
+        File.WriteAllBytes(path, content)
+        Answer(path)
+        ClickLabel(n)
+    End Sub
+
+    ''' <summary>Answers the next file dialog with a new file of this name; returns its path.</summary>
+    Function AnswerNew(name As String) As String
+        Dim path As String = TempFile(name)
+        File.Delete(path)
+        Answer(path)
+        Return path
+    End Function
+
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
         For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
             If open.GetType().Name = "MessageBoxForm" Then
