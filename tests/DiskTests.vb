@@ -21,10 +21,6 @@ Public Class DiskTests
         Return If(File.Exists(out), File.ReadAllBytes(out), Nothing)
     End Function
 
-    Private Function Enabled() As Integer()
-        Return Enumerable.Range(0, 17).Where(Function(n) Module1.lbl(n).Enabled).ToArray()
-    End Function
-
     <Fact>
     Sub Open_TellsPcodeTiAndAlienImagesApart()
         OpenDisk("open.dsk", Ui.PcodeImage("VOL", {Text1()}))
@@ -40,7 +36,7 @@ Public Class DiskTests
         Dim alien(9999) As Byte
         For i = 0 To alien.Length - 1 : alien(i) = 65 : Next
         OpenDisk("alien.dsk", alien)
-        Assert.Equal({0, 12, 14}, Enabled())
+        Assert.Equal({0, 12, 14}, Ui.EnabledLabels())
         Assert.Empty(f.ListBox1.Items)
     End Sub
 

@@ -11,8 +11,7 @@ Public Class StartTests
         Assert.Equal("New P-code disk", f.Label12.Text)
         Assert.Equal("New TI disk", f.Label14.Text)
         Assert.StartsWith("Save as", f.Label2.Text)
-        Dim enabled = Enumerable.Range(0, 17).Where(Function(n) CType(f.Controls("Label" & n), Label).Enabled).ToArray()
-        Assert.Equal(New Integer() {0, 12, 14}, enabled)
+        Assert.Equal({0, 12, 14}, Ui.EnabledLabels())
         Assert.Contains(Ui.Items(f.ListBox1), Function(s) s.StartsWith("I made this program"))
     End Sub
 

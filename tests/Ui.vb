@@ -109,6 +109,12 @@ Module Ui
         Run("Label0_MouseUp", Module1.lbl(n), New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
     End Sub
 
+    ''' <summary>The numbers of the menu labels that are enabled.</summary>
+    Function EnabledLabels() As Integer()
+        Form()
+        Return Enumerable.Range(0, 17).Where(Function(n) Module1.lbl(n).Enabled).ToArray()
+    End Function
+
     Function Items(list As ListBox) As List(Of String)
         Return list.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList()
     End Function
@@ -156,7 +162,7 @@ Module Ui
         For n = 0 To files.Length - 1
             PutWord(b, 256 + n * 2, 2 + n)
             Dim fdr As Integer = (2 + n) * 256
-            For i = 0 To 9 : b(fdr + i) = CByte(AscW((files(n).Name & "          ")(i))) : Next
+            PutTiName(b, fdr, files(n).Name)
             b(fdr + 12) = files(n).Kind
             PutWord(b, fdr + 14, files(n).Blocks)
             Dim last As Integer = files(n).Blocks - 1
@@ -167,10 +173,15 @@ Module Ui
     End Function
 
     Private Sub TiHeader(b() As Byte, name As String, sectors As Integer)
-        For i = 0 To 9 : b(i) = CByte(AscW((name & "          ")(i))) : Next
+        PutTiName(b, 0, name)
         PutWord(b, 10, sectors)
         b(12) = CByte(If(sectors > 720, 18, 9)) : b(13) = 68 : b(14) = 83 : b(15) = 75 : b(16) = 32 : b(17) = 40
         b(18) = 2 : b(19) = CByte(If(sectors > 720, 2, 1))
+    End Sub
+
+    ''' <summary>A TI name: ten bytes, padded with spaces.</summary>
+    Private Sub PutTiName(b() As Byte, at As Integer, name As String)
+        For i = 0 To 9 : b(at + i) = CByte(AscW((name & "          ")(i))) : Next
     End Sub
 
     Sub PutWord(b() As Byte, at As Integer, w As Integer)
