@@ -744,7 +744,7 @@ Partial Public Class Form1
         move1 = False
         lbl(EF).Text = "Explore FDR"
         pref = ListBox1.SelectedIndex
-        Call showFDR()
+        If PDisk Then Call showFDR()
 
     End Sub
 End Class

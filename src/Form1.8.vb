@@ -110,27 +110,24 @@ Partial Public Class Form1
     End Sub
 
     Private Sub get_pcode()
-        Dim l1, l0 As Integer
+        Dim l0 As Integer
         Dim bt, x, z, xf, lengte, lengte_len As Integer
         Dim lbs As Integer
 
         openpcode()
         If loadstatus Then
-            ' The import reads a 26-byte trailer at the end of the file. Its big-endian words at
-            ' offsets 0 and 2 are taken as the old start and end blocks, and the byte at offset 6
-            ' must be below 16.
-            l1 = txtbuf(length_file - 26)
-            l1 = l1 << 8
-            l1 = l1 + txtbuf(length_file - 25)
+            ' The import reads the 24-byte trailer that save_pcode writes at the end of the file:
+            ' the big-endian block count, then bytes 4 to 25 of the old entry, whose name length
+            ' (offset 4 of the trailer) must be below 16.
             l0 = txtbuf(length_file - 24)
             l0 = l0 << 8
             l0 = l0 + txtbuf(length_file - 23)
 
             bt = txtbuf(length_file - 20)
-            ' Only l0 > l1 with bt < 16 goes ahead. An equal or reversed pair means a zero or
-            ' negative length, and the message below is shown instead.
-            If l0 > l1 And bt < 16 Then
-                If Check_size((l0 - l1), 1) Then
+            ' Only l0 > 0 with bt < 16 goes ahead. A zero count means no blocks, and the message
+            ' below is shown instead.
+            If l0 > 0 And bt < 16 Then
+                If Check_size(l0, 1) Then
 
                     ' NumFiles is raised before xf is computed, so xf is the new slot and xf - 24
                     ' is the end-block word of the slot before it. The new file starts where that
@@ -138,17 +135,17 @@ Partial Public Class Form1
                     NumFiles += 1
                     z = getWord(1040)
                     putWord(1040, z + 1)
-                    lengte = (l0 - l1)
+                    lengte = l0
                     xf = NumFiles * 26 + 1024
                     z = getWord(xf - 24)
                     lbs = z * 512 + 0
 
-                    ' Example: previous end 40, l1 = 10, l0 = 13 gives start 40, end 43, and 1536
-                    ' bytes copied to offset 20480.
+                    ' Example: previous end 40, l0 = 3 gives start 40, end 43, and 1536 bytes
+                    ' copied to offset 20480.
                     putWord(xf, z)
                     putWord(xf + 2, z + lengte)
 
-                    ' Bytes 4 to 25 of the trailer fill the rest of the entry, so the old name and
+                    ' Bytes 2 to 23 of the trailer fill entry bytes 4 to 25, so the old name and
                     ' other fields come back with the file.
                     For x = 4 To 25
                         buff(xf + x) = txtbuf(x + length_file - 26)
@@ -808,8 +805,8 @@ Partial Public Class Form1
         lsct = 0
         For side = 0 To 1
             For track = 0 To 39
-                ' Each track is 16 leading zeros plus 9 sectors of 565 bytes, 5101 bytes in all.
-                ' 80 tracks make 408080 bytes, which fits in the 602113-element buffer.
+                ' Each track is 16 leading zeros plus 9 sectors of 334 bytes and a 231-byte fill,
+                ' 3253 bytes in all. 80 tracks make 260240 bytes, which fits in the 602113-element buffer.
                 For s = 1 To 16
                     inbuff(len_dsk) = 0
                     len_dsk += 1
@@ -877,10 +874,10 @@ Partial Public Class Form1
                         inbuff(len_dsk) = &HFF
                         len_dsk += 1
                     Next
-                    For b = 1 To 231
-                        inbuff(len_dsk) = &HFF
-                        len_dsk += 1
-                    Next
+                Next
+                For b = 1 To 231
+                    inbuff(len_dsk) = &HFF
+                    len_dsk += 1
                 Next
             Next
             lsct = 0

@@ -74,15 +74,19 @@ Public Class DiskTests
 
     <Fact>
     Sub SaveAs_ConvertsBetweenSectorAndTrackImagesAndSizes()
-        Ui.Open("sector720.dsk", Text1())
+        Ui.Open("sector720.dsk", Text1(), New PFile("FAR", 5, 1, Ui.Bytes("FAR AWAY DATA")) With {.Gap = 240})
         Ui.ClickLabel(2)
         f.Radio8.PerformClick()
-        Assert.Equal(260240, SaveDisk("track720.dsk").Length)
+        Dim track() As Byte = SaveDisk("track720.dsk")
+        Assert.Equal(260240, track.Length)
+        Assert.Contains("FAR AWAY DATA", Text.Encoding.ASCII.GetString(track))
 
-        OpenDisk("track720.dsk", File.ReadAllBytes(Ui.TempFile("track720.dsk")))
+        OpenDisk("track720.dsk", track)
         Assert.StartsWith("Save as Track Image", f.Label2.Text)
         Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("HELLO.TEXT"))
+        Assert.Equal("FAR AWAY DATA", Text.Encoding.ASCII.GetString(Ui.Disk(), 250 * 512, 13))
         Ui.ClickLabel(2)
+        Assert.Contains("Track Image 720 sectors", f.Label_SaveAs.Text)
         f.Radio7.PerformClick()
         Dim back() As Byte = SaveDisk("back720.dsk")
         Assert.Equal(File.ReadAllBytes(Ui.TempFile("sector720.dsk")), back)
@@ -275,7 +279,11 @@ Public Class DiskTests
 
     <Fact>
     Sub ShowTiDirectory_ListsSizesTypesAndSectorChains()
-        OpenDisk("tidir.dsk", Ui.TiImage("TIDIR", New PFile("PROG1", 1, 10, {}), New PFile("NOTES", 128 + 8, 3, {})))
+        Ui.Open("beforeti.dsk", Text1())
+        f.CheckBox1.Checked = True ' long listing, hidden but still ticked on the TI disk
+        Dim ti() As Byte = Ui.TiImage("TIDIR", New PFile("PROG1", 1, 10, {}), New PFile("NOTES", 128 + 8, 3, {}))
+        ti(1026) = &HE5 : ti(1027) = &HE5
+        OpenDisk("tidir.dsk", ti)
         Ui.ClickLabel(13)
         Dim rows = Ui.Items(f.ListBox1)
         Assert.Equal("Name         Size  Type      Pr  FDR  Data in sectors", rows(0))

@@ -36,22 +36,23 @@ Public Class FileTests
 
     <Fact>
     Sub SavePcodeAndGetPcode_RoundTripAFileWithItsEntry()
-        Dim code(1023) As Byte
-        Array.Copy(Ui.Bytes("CODE"), code, 4)
-        Ui.Open("pcodeout.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("X.CODE", 2, 2, code))
-        Dim out As String = Ui.AnswerNew("x.code")
+        Dim full() As Byte = Ui.Bytes(New String("Z"c, 512)) ' its last word is not zero
+        Ui.Open("pcodeout.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("FULL", 5, 1, full))
+        Dim entry() As Byte = Ui.Disk().Skip(1024 + 2 * 26 + 4).Take(22).ToArray()
+        Dim out As String = Ui.AnswerNew("full.pcode")
         Ui.FileMenu(1, 3)
         Dim saved() As Byte = File.ReadAllBytes(out)
-        Assert.Equal(1024 + 24, saved.Length)
-        Assert.Equal(2, Ui.Word(saved, 1024))
-        Assert.Equal("X.CODE", Encoding.ASCII.GetString(saved, 1024 + 5, saved(1024 + 4)))
+        Assert.Equal(512 + 24, saved.Length)
+        Assert.Equal(1, Ui.Word(saved, 512))
 
         Ui.Open("pcodein.dsk", New PFile("B1", 5, 3, Ui.Bytes("OTHER")))
         Ui.Answer(out)
         Ui.ClickLabel(7)
-        Assert.Equal({9, 11, 2}, Ui.Entry("X.CODE"))
-        Assert.Equal("CODE", Ascii(9 * 512, 4))
-        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("X.CODE"))
+        Assert.Empty(Ui.Messages)
+        Assert.Equal({9, 10, 5}, Ui.Entry("FULL"))
+        Assert.Equal(entry, Ui.Disk().Skip(1024 + 2 * 26 + 4).Take(22))
+        Assert.Equal(full, Ui.Disk().Skip(9 * 512).Take(512))
+        Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("FULL"))
     End Sub
 
     <Fact>
