@@ -398,7 +398,7 @@ Partial Class Form1
             ListBox2.Visible = False
             PictureBox6.Visible = False
         End If
-        Label29.Visible = True
+        Label29.Visible = loadstatus
         Label29.Text = "LOADED"
         Timer1.Interval = 2000
         Timer1.Start()
@@ -716,15 +716,16 @@ Partial Class Form1
             TextBox3.Text = "TI"
             plaatsinhoudTI()
             plaatsinhoudPC()
-            For N As Long = 512 To length_dsk - 1  '512 omzetten alleen het eerst begin
+            For N As Long = 512 To 256 * DS - 1  '512 omzetten alleen het eerst begin
                 buff(N) = inbuff(N)
             Next
         Else
-            For N As Long = 0 To length_dsk - 1
+            For N As Long = 0 To 256 * DS - 1
                 buff(N) = inbuff(N)
             Next
         End If
-        ' length_dsk is set from DS only after the copies above, which still use the old length.
+        ' length_dsk is set from DS only after the copies above; the copies back to buff run to
+        ' the new size, so a grown disk keeps the &HE5 fill.
         length_dsk = 256 * DS
         image = "Sector Image"
         image1 = image

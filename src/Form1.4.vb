@@ -127,6 +127,8 @@ Partial Public Class Form1
             b = disc_sizeP
         End If
         ' toon van de disk, sector bij sector of block bij block
+        ' An entry that is no number reverts to the last accepted one, as in TextBox23_KeyUp.
+        If Not IsNumeric(TextBox23.Text) Then TextBox23.Text = oldTB23
         If CDbl(TextBox23.Text) > b - 1 Then TextBox23.Text = b - 1
         If CDbl(TextBox23.Text) < 0 Then TextBox23.Text = 0
         ' Label21 is visible only above index 0, and Label22 only below the last index b - 1.
@@ -760,9 +762,10 @@ Partial Public Class Form1
             Dim Write As FileStream
             If System.IO.File.Exists(file_out) Then
                 Try
-                    ' An existing file is opened with write sharing. If another program blocks it,
-                    ' only the message is shown and geopendfile stays unchanged.
-                    Write = New FileStream(file_out, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+                    ' An existing file is opened with write sharing and cut to the new image. If
+                    ' another program blocks it, only the message is shown and geopendfile stays
+                    ' unchanged.
+                    Write = New FileStream(file_out, FileMode.Truncate, FileAccess.Write, FileShare.ReadWrite)
                     Dim Writer As New BinaryWriter(Write)
                     Writer.Write(inbuff, 0, length_dsk)
                     Writer.Close()
@@ -773,6 +776,7 @@ Partial Public Class Form1
 
                 Catch ex As Exception
                     MsgBox("Disk not saved. Wait until the program, where the disk is opened, is ready and try again.")
+                    space = False
 
                 End Try
             Else
@@ -788,7 +792,7 @@ Partial Public Class Form1
             End If
 
         End If
-        Label29.Visible = True
+        Label29.Visible = space
         Label29.Text = "SAVED"
         Timer1.Interval = 2000
         Timer1.Start()

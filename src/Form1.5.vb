@@ -424,7 +424,7 @@ Partial Public Class Form1
     ''' offset a.
     ''' </summary>
     Private Sub ptDate(ByVal a As Integer, ByVal y As Integer, ByVal m As Integer, ByVal d As Integer)
-        Dim d1, d2 As Short
+        Dim d1, d2 As Integer
         d1 = y Mod 100
         d1 = d1 << 9
         d2 = m

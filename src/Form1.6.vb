@@ -385,10 +385,10 @@ Partial Public Class Form1
         For d = a To b
             Select Case buff(d)
 
-                ' Bytes 32 to 127 are copied as they are; every other byte is written as its
-                ' decimal value in brackets, e.g. 5 becomes "[5]" and 200 "[200]", the form
-                ' maak_pdata reads back.
-                Case 32 To 127
+                ' Bytes 32 to 127 but "[" are copied as they are; every other byte is written as
+                ' its decimal value in brackets, e.g. 5 becomes "[5]", 200 "[200]" and "[" "[91]",
+                ' the form maak_pdata reads back.
+                Case 32 To 90, 92 To 127
 
                     txtbuf_count += 1
                     txtbuf(txtbuf_count) = buff(d)
@@ -504,6 +504,8 @@ Partial Public Class Form1
                                     tel = 32
                                     i -= 1
                                     ff = True
+                                Case Else
+                                    i += 1 ' dropped, like other control bytes
                             End Select
                         Loop
                         ' Indents wider than 45 columns fall back to no indent.
@@ -517,6 +519,7 @@ Partial Public Class Form1
                     ElseIf p4 > 76 Then
                         p3 += 1
                         tBuf(p3) = 13
+                        RFlag = True
                         p4 = 0
                         Do Until wnBuf(i) = 13 Or i > wnEnd - 1
                             i += 1
@@ -552,6 +555,8 @@ Partial Public Class Form1
                                     tel = 32
                                     i -= 1
                                     ff = True
+                                Case Else
+                                    i += 1 ' dropped, like other control bytes
                             End Select
                         Loop
 
@@ -700,7 +705,7 @@ Partial Public Class Form1
         w = p3 \ 512
         aantalblocks = w
         w = p3 Mod 512
-        If w > 0 Then
+        If w >= 0 Then
             aantalblocks += 1
             For i = w To 512
                 p3 += 1
@@ -769,7 +774,7 @@ Partial Public Class Form1
                     txbufPnt += 1
                 Loop
                 xtBufEndPnt += 1024
-                xtBufPnt = xtBufPnt + 1024
+                xtBufPnt = xtBufPnt + 1023
                 aantalblocks += 2
             End If
         Loop
@@ -966,6 +971,7 @@ Partial Public Class Form1
 
         ListBox1.ClearSelected()
         ' The arithmetic on the text relies on VB's string-to-number conversion.
+        If Not IsNumeric(TextBox23.Text) Then TextBox23.Text = oldTB23
         TextBox23.Text -= 1
         lbl(welke).BackColor = Color.RoyalBlue
         lbl(VB).BackColor = Color.MediumBlue
@@ -1009,6 +1015,7 @@ Partial Public Class Form1
 
 
         ListBox1.ClearSelected()
+        If Not IsNumeric(TextBox23.Text) Then TextBox23.Text = oldTB23
         TextBox23.Text += 1
 
         lbl(welke).BackColor = Color.RoyalBlue

@@ -438,6 +438,7 @@ Partial Public Class Form1
         If FreeBlocks < 4 Then
             MessageBox.Show(
               "not enough space at disk to make a Duplicate Direction")
+            Exit Sub ' nothing made, so the directory keeps its end block 6
         Else
             If lastFreeBlock < 4 Then
                 Crunch()
@@ -514,8 +515,9 @@ Partial Public Class Form1
             naar += 1
         Next
         naar = naar - 1
-        ' The freed tail is refilled with &HEA, the same filler addspace writes.
-        For x2 = naar To disc_size * 256
+        ' The freed tail after the last moved byte is refilled with &HEA, the same filler
+        ' addspace writes.
+        For x2 = naar + 1 To disc_size * 256
             buff(x2) = &HEA
         Next
         CheckBox2.Checked = False
@@ -599,9 +601,9 @@ Partial Public Class Form1
 
                 x2 = getWord(x1)
 
-                ' Example: disc_sizeP = 360, van = 4, lastFreeBlock = 10 gives naar = 354 * 512 =
-                ' 181248. Bytes from there down to einde move up by aantal.
-                naar = (disc_sizeP + van - lastFreeBlock) * 512
+                ' Example: disc_sizeP = 360, lastFreeBlock = 10 gives naar = 350 * 512 - 1 =
+                ' 179199, the last byte in use. Bytes from there down to einde move up by aantal.
+                naar = (disc_sizeP - lastFreeBlock) * 512 - 1
                 einde = x2 * 512
                 aantal = van * 512
 

@@ -67,8 +67,10 @@ Public Class DiskTests
         Assert.Equal(Ui.TempFile("saved.dsk"), f.txt_filenaam.Text)
 
         f.TextBox2.Text = "again"
+        File.WriteAllBytes(Ui.TempFile("saved.dsk"), New Byte(299999) {}) ' a larger file is cut to the image
         Ui.ClickLabel(16)
         saved = File.ReadAllBytes(Ui.TempFile("saved.dsk"))
+        Assert.Equal(184320, saved.Length)
         Assert.Equal("AGAIN", Text.Encoding.ASCII.GetString(saved, 1031, saved(1030)))
     End Sub
 
@@ -135,6 +137,9 @@ Public Class DiskTests
         Assert.Equal(today, Ui.Word(Ui.Disk(), 1044))
         Assert.Equal(today, Ui.Word(Ui.Disk(), 3092))
         Assert.Equal(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,2} {1:MMM yy}", Date.Now.Day, Date.Now), f.TextBox12.Text)
+
+        Ui.Run("ptDate", 1044, 1990, 5, 12) ' a year from 64 on fills the top bit
+        Assert.Equal((90 << 9) + (12 << 4) + 5, Ui.Word(Ui.Disk(), 1044))
     End Sub
 
     <Fact>
@@ -159,6 +164,14 @@ Public Class DiskTests
         Ui.Run("TextBox23_KeyUp", f.TextBox23, New KeyEventArgs(Keys.X))
         Assert.Equal("359", f.TextBox23.Text)
         Assert.StartsWith("Diskblocknr: 359", CStr(f.ListBox2.Items(0)))
+
+        f.TextBox23.Text = ""
+        Ui.Run("TextBox23_KeyUp", f.TextBox23, New KeyEventArgs(Keys.Back))
+        Ui.Run("Label22_Click", f.Label22, EventArgs.Empty)
+        Assert.Equal("1", f.TextBox23.Text)
+        f.TextBox23.Text = "abc" ' pasted, no key: back to the last number typed
+        Ui.ClickLabel(4)
+        Assert.Equal("0", f.TextBox23.Text)
     End Sub
 
     <Fact>
@@ -227,6 +240,13 @@ Public Class DiskTests
         Assert.Equal(6, Ui.Word(Ui.Disk(), 1050))
         Assert.Equal("FIRST", Text.Encoding.ASCII.GetString(Ui.Disk(), 6 * 512, 5))
         Assert.Equal("Make Dupl. Dir.", f.Label10.Text)
+
+        Ui.Open("nodup.dsk", New PFile("BIG", 5, 351, {1})) ' three blocks free
+        Ui.Run("Label10_Click", f.Label10, EventArgs.Empty)
+        Ui.ClickLabel(10)
+        Assert.Equal({"not enough space at disk to make a Duplicate Direction"}, Ui.Messages)
+        Assert.Equal(6, Ui.Word(Ui.Disk(), 1026))
+        Assert.Equal("Make Dupl. Dir.", f.Label10.Text)
     End Sub
 
     <Fact>
@@ -238,6 +258,12 @@ Public Class DiskTests
         Assert.Equal("SECOND", Text.Encoding.ASCII.GetString(Ui.Disk(), 7 * 512, 6))
         Assert.Equal(2, Ui.Items(f.ListBox1).Where(Function(r) r.Contains("EMPTY") OrElse r.Contains(" A2 ")).Count())
         Assert.False(f.Label11.Enabled)
+
+        Dim last(350 * 512 - 1) As Byte ' the file ends in the disk's last byte
+        last(last.Length - 1) = 65
+        Ui.Open("tolast.dsk", New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("A2", 5, 350, last) With {.Gap = 3})
+        Ui.ClickLabel(11)
+        Assert.Equal(65, Ui.Disk()(357 * 512 - 1))
     End Sub
 
     <Fact>

@@ -75,6 +75,10 @@ Public Class FileTests
                      TextBlocks("NOTES01.TEXT").Substring(0, 35))
         Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.Contains("NOTES01.TEXT"))
 
+        Dim ctl() As Byte = Ui.Bytes("one" & vbCrLf & vbTab & vbLf & "two" & vbCrLf & "  ").Concat({CByte(200)}).Concat(Ui.Bytes("three" & vbCrLf)).ToArray()
+        Ui.ClickWithFile(8, "ctl.txt", ctl) ' other bytes in an indent are dropped
+        Assert.Equal(ChrW(16) & " one" & vbCr & ChrW(16) & """two" & vbCr & ChrW(16) & """three" & vbCr & ChrW(0), TextBlocks("CTL.TEXT").Substring(0, 21))
+
         Ui.ClickWithFile(8, "big.txt", Ui.Bytes(New String("x"c, 10001)))
         Assert.Equal({"file too big"}, Ui.Messages)
         Assert.Null(Ui.Entry("BIG.TEXT"))
@@ -98,6 +102,13 @@ Public Class FileTests
         Ui.FileMenu(0, 4)
         lines(40) = New String("w"c, 79)
         Assert.Equal(String.Join(vbCrLf, lines) & vbCrLf, File.ReadAllText(out))
+
+        ' Lines of 32 bytes and one of 33: a CR falls 1025 bytes after the second page's start.
+        lines = Enumerable.Range(1, 70).Select(Function(n) New String(ChrW(64 + n Mod 26), If(n = 32, 30, 29))).ToList()
+        Ui.ClickWithFile(8, "edge.txt", Ui.Bytes(String.Join(vbCrLf, lines) & vbCrLf))
+        text = TextBlocks("EDGE.TEXT")
+        Assert.StartsWith(ChrW(16) & " ", text.Substring(2048))
+        Assert.EndsWith(vbCr, text.Substring(1024, 1024).TrimEnd(ChrW(0)))
     End Sub
 
     <Fact>
@@ -109,7 +120,12 @@ Public Class FileTests
 
         f.ListBox1.SelectedIndex = 1
         Ui.Run("savedat")
-        Assert.Equal("AB[7]C[200]*D[x]yz", Encoding.ASCII.GetString(CType(Ui.GetF("txtbuf"), Byte()), 0, CInt(Ui.GetF("txtbuf_lng"))))
+        Assert.Equal("AB[7]C[200]*D[91]x]yz", Encoding.ASCII.GetString(CType(Ui.GetF("txtbuf"), Byte()), 0, CInt(Ui.GetF("txtbuf_lng"))))
+
+        Dim odd() As Byte = Ui.Bytes(New String("d"c, 512) & "Z") ' one byte into a second block
+        Ui.ClickWithFile(9, "odd.dat", odd)
+        Assert.Equal({8, 10, 5}, Ui.Entry("ODD"))
+        Assert.Equal(odd, Ui.Disk().Skip(8 * 512).Take(513))
     End Sub
 
     <Fact>
@@ -134,6 +150,14 @@ Public Class FileTests
         Assert.Equal("SECOND", Ascii(11 * 512, 6))
         Assert.Equal({6, 7, 5}, Ui.Entry("A1"))
         Assert.True(f.Label11.Enabled)
+
+        Dim img() As Byte = Ui.PcodeImage("WORK", {New PFile("A1", 5, 1, Ui.Bytes("FIRST")), New PFile("A2", 5, 348, Ui.Bytes("SECOND"))})
+        For i = 355 * 512 To img.Length - 1 : img(i) = &HE5 : Next ' five formatted blocks free at the end
+        Ui.Reload("spacefull.dsk", img)
+        Dim beyond() As Byte = Ui.Disk().Skip(184320).Take(4096).ToArray()
+        Ui.FileMenu(1, 1)
+        Assert.Equal({11, 359, 5}, Ui.Entry("A2"))
+        Assert.Equal(beyond, Ui.Disk().Skip(184320).Take(4096))
     End Sub
 
     <Fact>
