@@ -468,11 +468,10 @@ Partial Public Class Form1
     ''' +24.
     ''' </summary>
     Private Sub getPfiles(ByVal a As Integer, ByVal wrng As Boolean)
-        Dim j, dtint, sa As Integer
-        sa = 1024
+        Dim j, dtint As Integer
         wrng = False
         Try
-            j = (a * 26) + sa
+            j = (a * 26) + 1024
             FFBlock(a) = getWord(j)
             LFBlock(a) = getWord(j + 2)
             Select Case buff(j + 5)
@@ -738,12 +737,9 @@ Partial Public Class Form1
     ''' Switching between long and short view leaves explore mode and rebuilds the listing.
     ''' </summary>
     Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
-        Dim pref As Integer
-
         Explore = False
         move1 = False
         lbl(EF).Text = "Explore FDR"
-        pref = ListBox1.SelectedIndex
         If PDisk Then Call showFDR()
 
     End Sub

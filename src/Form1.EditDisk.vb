@@ -3,7 +3,6 @@ Partial Public Class Form1
 
     Private Sub ListBox3_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox3.SelectedIndexChanged
         Dim szMenu As String
-        Dim fil_nr As Integer
         ' The menu item index chooses the action, and wclick selects among the edit options in
         ' items 4 and 5.
         szMenu = CStr(ListBox3.SelectedIndex)
@@ -12,10 +11,7 @@ Partial Public Class Form1
                 rename_file()
                 cancel()
             Case CStr(1)        'insert p-code
-                fil_nr = editfile
-                If CheckBox1.Checked = True Then
-                End If
-                Call addspace(fil_nr)
+                Call addspace(editfile)
                 cancel()
                 dsk_change = True
                 showFDR()
@@ -226,7 +222,6 @@ Partial Public Class Form1
     Private Sub TextBox4_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox4.TextChanged
         Dim ttt As String
         Dim p As Integer
-        Dim lgth As Integer
 
         ' nm_change is set only by a mouse click, so text put in by code is not written to the
         ' image. The caret is saved because assigning Text moves it.
@@ -234,9 +229,8 @@ Partial Public Class Form1
             p = TextBox4.SelectionStart
             ttt = remove_space(TextBox4.Text)
             ttt = UCase(ttt)
-            lgth = 1030
             ' 1030 is the name field of directory entry 0 (1024 + 0 * 26 + 6).
-            putName(ttt, lgth)
+            putName(ttt, 1030)
             TextBox4.Text = ttt
             TextBox4.SelectionStart = p
         End If
@@ -303,14 +297,12 @@ Partial Public Class Form1
     Private Sub TextBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox2.TextChanged
         Dim ttt As String
         Dim p As Integer
-        Dim lgth As Integer
 
         If nm_change Then
             p = TextBox2.SelectionStart
             ttt = remove_space(TextBox2.Text)
             ttt = UCase(ttt)
-            lgth = 1030
-            putName(ttt, lgth)
+            putName(ttt, 1030)
             TextBox2.Text = ttt
             TextBox2.SelectionStart = p
         End If
@@ -329,8 +321,6 @@ Partial Public Class Form1
     Private Sub txtDiskName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDiskName.TextChanged
         Dim ttt As String
         Dim p As Integer
-        Dim lgth As Integer
-        Dim ttt1 As Byte
         Dim x1 As Integer
 
         If NoTI_dsk Then
@@ -350,10 +340,8 @@ Partial Public Class Form1
 
             ttt = Mid(ttt, 1, 10)
 
-            lgth = 0
             For x1 = 1 To Len(ttt)
-                ttt1 = Asc(Mid(ttt, x1, 1))
-                buff(lgth + (x1 - 1)) = ttt1
+                buff(x1 - 1) = Asc(Mid(ttt, x1, 1))
             Next
 
         End If
@@ -374,15 +362,13 @@ Partial Public Class Form1
     Private Sub TextBox3_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox3.TextChanged
         Dim ttt As String
         Dim p As Integer
-        Dim lgth As Integer
 
         If nm_change Then
             p = TextBox3.SelectionStart
 
             ttt = remove_space(TextBox3.Text)
             ttt = UCase(ttt)
-            lgth = 1030
-            putName(ttt, lgth)
+            putName(ttt, 1030)
             TextBox3.Text = ttt
             TextBox3.SelectionStart = p
         End If
@@ -458,7 +444,7 @@ Partial Public Class Form1
         emptyflag = False
     End Sub
     Private Sub Crunch()
-        Dim start, aantal As String
+        Dim aantal As String
         Dim naar_sector As Integer
         Dim n As Integer
         Dim dupadr As Double
@@ -467,7 +453,6 @@ Partial Public Class Form1
         ' closed. The longblocks values for earlier gaps stay valid.
         For n = longregels - 1 To 0 Step -1
             If Mid(longdir(n), 1, 20) = "     EMPTY          " Then
-                start = longblocks(n, 0)
                 ' Gap size in blocks is end minus start plus one. naar_sector is the entry after
                 ' the gap, and its data and address words move down by that amount.
                 aantal = longblocks(n, 1) - longblocks(n, 0) + 1
@@ -727,29 +712,23 @@ Partial Public Class Form1
 
     End Function
     Private Sub radio7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio7.Click
-        Dim ttt As String
         image1 = "Sector Image"
         imageSect = "720 sectoren"
         dsk_change1 = True
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
     End Sub
 
     Private Sub radio8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio8.Click
-        Dim ttt As String
         image1 = "Track image"
         imageSect = "720 sectoren"
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
         dsk_change1 = True
     End Sub
 
     Private Sub radio9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio9.Click
-        Dim ttt As String
         image1 = "Sector image"
         imageSect = "1440 sectoren"
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
         dsk_change1 = True
     End Sub
 
@@ -758,38 +737,30 @@ Partial Public Class Form1
 
     End Sub
     Private Sub radio10_aan()
-        Dim ttt As String
         Radio10.Checked = True
         ' Unlike the other format buttons, this one labels with image, not image1, and clears
         ' dsk_change1.
-        ttt = "Save as " & image & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image & vbCrLf & imageSect
         dsk_change1 = False
     End Sub
     Private Sub radio11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio11.Click
-        Dim ttt As String
         image1 = "TI Disk"
         imageSect = "720 sectoren"
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
         dsk_change1 = True
     End Sub
 
     Private Sub radio12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio12.Click
-        Dim ttt As String
         image1 = "TI Disk"
         imageSect = "1440 sectoren"
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
         dsk_change1 = True
     End Sub
 
     Private Sub radio13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio13.Click
-        Dim ttt As String
         image1 = "Track image"
         imageSect = "1440 sectoren"
-        ttt = "Save as " & image1 & vbCrLf & imageSect
-        Label2.Text = ttt
+        Label2.Text = "Save as " & image1 & vbCrLf & imageSect
         dsk_change1 = True
     End Sub
 

@@ -93,7 +93,6 @@ Partial Public Class Form1
     Private Sub Showcontent(beginBl As Integer, eindBl As Integer)
         Dim tekst As String = ""
         Dim tk2 As String = ""
-        Dim tk3 As String = ""
         Dim tk4 As String = ""
         htxt = ""
         Dim a As Integer
@@ -373,7 +372,6 @@ Partial Public Class Form1
         Dim txtbuf_count As Integer = -1
 
         Dim tx1 As String
-        Dim tx3 As String = ""
 
 
         ' Trailing zero bytes are not saved.
@@ -392,22 +390,17 @@ Partial Public Class Form1
 
                     txtbuf_count += 1
                     txtbuf(txtbuf_count) = buff(d)
-                    tx3 = tx3 + Chr(buff(d))
 
                 Case Else
-                    tx3 = ""
                     txtbuf_count += 1
                     txtbuf(txtbuf_count) = 91
-                    tx3 = tx3 + "["
                     tx1 = (buff(d)).ToString
                     For e = 1 To Len(tx1)
                         txtbuf_count += 1
                         txtbuf(txtbuf_count) = Asc(Mid(tx1, e, 1))
-                        tx3 = tx3 + Mid(tx1, e, 1)
                     Next
                     txtbuf_count += 1
                     txtbuf(txtbuf_count) = 93
-                    tx3 = tx3 + "]"
 
             End Select
         Next
@@ -1055,7 +1048,6 @@ Partial Public Class Form1
         ListBox1.ClearSelected()
         Dim dgt As Integer
         Dim di_size As Integer
-        Dim lgt As Integer
 
         If TextBox23.Text <> "" Then
             Try
@@ -1075,8 +1067,6 @@ Partial Public Class Form1
             di_size = disc_sizeP
         End If
         If tiD Then CheckBox2.Visible = True
-
-        lgt = 75
 
 
         CheckBox2.Checked = True

@@ -567,7 +567,6 @@ Partial Public Class Form1
                 ' FileShare.ReadWrite lets the image be opened while another program holds it
                 ' open, as long as that program allows sharing.
                 Using reader As New FileStream(disk_name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                    Dim myFileExt As String = System.IO.Path.GetExtension(disk_name)
                     length_dsk = reader.Length
                     filestatus = True
                     ' A zero-length file clears loadstatus and filestatus, but it is still smaller
@@ -626,7 +625,6 @@ Partial Public Class Form1
             disk_name = OpenFileDialog1.FileName.ToString()
             filenameExt = System.IO.Path.GetFileName(disk_name)
             filename = System.IO.Path.GetFileNameWithoutExtension(disk_name)
-            Dim c As Integer = Asc(Mid(filename, 1, 1))
             Dim len1 As Integer = Len(filename)
             For i = 1 To len1
                 ' Any character with a code above 95 is shifted down by 32. For example, 'a' (97)
@@ -664,7 +662,6 @@ Partial Public Class Form1
             filenameExt = System.IO.Path.GetFileName(disk_name)
             filename = System.IO.Path.GetFileNameWithoutExtension(disk_name)
 
-            Dim c As Integer = Asc(Mid(filename, 1, 1))
             Dim len1 As Integer = Len(filename)
             For i = 1 To len1
                 If Asc(Mid(filename, i, 1)) > 95 Then Mid(filename, i, 1) = Chr(Asc(Mid(filename, i, 1)) - 32)
@@ -701,7 +698,6 @@ Partial Public Class Form1
             disk_name = OpenFileDialog1.FileName.ToString()
             filenameExt = System.IO.Path.GetFileName(disk_name)
             filename = System.IO.Path.GetFileNameWithoutExtension(disk_name)
-            Dim c As Integer = Asc(Mid(filename, 1, 1))
             Dim len1 As Integer = Len(filename)
             For i = 1 To len1
                 If Asc(Mid(filename, i, 1)) > 95 Then Mid(filename, i, 1) = Chr(Asc(Mid(filename, i, 1)) - 32)
@@ -753,9 +749,7 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub resave()
-        Dim vullen As Boolean = True
-
-        If vullen Then vul_inBuff() ' en maak disk
+        vul_inBuff() ' en maak disk
 
         If space Then
             txt_filenaam.Text = file_out

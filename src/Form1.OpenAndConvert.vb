@@ -9,8 +9,6 @@ Partial Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Dim Assembly_name As String = My.Application.Info.AssemblyName
-        Dim processname As String = System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath)
         ' A change noted in dsk_change1 also counts as an unsaved change.
         If dsk_change1 = True Then
             dsk_change = True
@@ -511,18 +509,13 @@ Partial Class Form1
         ' neither a P-code disk nor a TI disk.
         CheckPDisk() 'need to know if Fdr is there
         If PDisk = False And NoTI_dsk = True Then NoDsk = True
-        Dim tekst As String = "Save as " & image & vbCrLf & imageSect
-
-        Label2.Text = tekst
+        Label2.Text = "Save as " & image & vbCrLf & imageSect
     End Sub
     Private Sub image_2_dsk() 'maakt buff() exact als image
-        Dim N As Long, M As Integer, Blknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer, adr As Integer
-        Dim recountrow As Integer = 0   'maximaal 1000 es blokken
+        Dim N As Long, M As Integer, Blknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
         Dim wspace As Long
         Dim stop_track As Boolean = False
-        Dim savebuff(1000, 2) As Byte  '3 dimensie skipped; 3th dimensie, testing sectorlength
         Dim backcount As Integer = 0
-        Dim skip(1000) As Integer
 
         'eerst testen of der eliminations zijn
         If inbuff(3) = 78 Then  'double dens; hi of low density deter pos 3
@@ -539,13 +532,12 @@ Partial Class Form1
         Do Until stop_track = True
             If inbuff(N) = 254 Then
                 N = N + 1
-                recountrow = recountrow + 1
 
                 ' The walk stops when fewer than 279 bytes follow the header byte, or when the
                 ' target offset would pass length_dsk, so a short last record is not copied.
                 If N + 278 > length_dsk Then stop_track = True
                 If stop_track = False Then
-                    Blknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2) : adr = inbuff(N + 3)
+                    Blknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2)
                     If sdsk = 0 Then
                         gtrack = Blknr 'gtrack= track
                         backcount = Blknr
@@ -767,12 +759,9 @@ Partial Class Form1
     Private Sub dsk_2_image()
         'moet geen naarinbuff, maar direct schrijven
         Dim N As Long, M As Integer, Blknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
-        Dim recountrow As Integer = 0
         Dim wspace As Long
         Dim stop_track As Boolean = False
-        Dim savebuff(1000, 2) As Byte  '3 dimensie skipped; 3th dimensie, testing sectorlength
         Dim backcount As Integer = 0
-        Dim skip(1000) As Integer
 
         N = 0
         'eerst testen of der eliminations zijn
@@ -786,7 +775,6 @@ Partial Class Form1
         Do Until stop_track = True
             If inbuff(N) = 254 Then
                 N = N + 1
-                recountrow = recountrow + 1
                 If N + 278 > length_dsk Then stop_track = True
                 If stop_track = False Then
                     'gtrack *256*9 + recnr*256 =disc_image

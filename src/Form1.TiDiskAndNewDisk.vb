@@ -766,10 +766,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub ti_disk_info()
-        Dim t As Integer = getWord(10)
         ' The header word at offset 10 replaces disc_size for later chain checks in getInfo.
-        disc_size = t
-        Dim b As Byte = buff(12)
+        disc_size = getWord(10)
         Dim Prot As String
         If buff(16) = 80 Then
             Prot = "Disk is protected"
