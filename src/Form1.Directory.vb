@@ -32,7 +32,7 @@ Partial Public Class Form1
         Dim ffb, ldfb, afb, ffb1, lfb1, lfblocks As Integer
         Dim lfb As Short
         Dim nstr, nstrj, lstr As String
-        Dim dt As [Boolean]
+        Dim dt As Boolean
         Space = True
         Dim nm As String
 
@@ -432,8 +432,8 @@ Partial Public Class Form1
         d2 = d
         d2 = d2 << 4
         d1 = d1 + d2
-        buff(a + 1) = (d1) And 255S
-        buff(a) = (d1) >> 8S
+        buff(a + 1) = d1 And 255
+        buff(a) = d1 >> 8
         buff(1045) = buff(a + 1)
         buff(1044) = buff(a)
         dsk_change = True

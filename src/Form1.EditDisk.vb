@@ -2,27 +2,25 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub ListBox3_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox3.SelectedIndexChanged
-        Dim szMenu As String
         ' The menu item index chooses the action, and wclick selects among the edit options in
         ' items 4 and 5.
-        szMenu = CStr(ListBox3.SelectedIndex)
-        Select Case szMenu
-            Case CStr(0)        'rename_file
+        Select Case ListBox3.SelectedIndex
+            Case 0        'rename_file
                 rename_file()
                 cancel()
-            Case CStr(1)        'insert p-code
+            Case 1        'insert p-code
                 Call addspace(editfile)
                 cancel()
                 dsk_change = True
                 showFDR()
-            Case CStr(2)        'delete file
+            Case 2        'delete file
                 cancel()
                 deleteFile(editfile)
                 dsk_change = True
-            Case CStr(3)        'save p-code
+            Case 3        'save p-code
                 cancel()
                 save_pcode()
-            Case CStr(4)        'can edit
+            Case 4        'can edit
                 Select Case wclick
                     Case 1
                         cancel()
@@ -33,7 +31,7 @@ Partial Public Class Form1
                         editData()
                         cancel()
                 End Select
-            Case CStr(5)        'text we can edit
+            Case 5        'text we can edit
                 Select Case wclick
                     Case 2
                         cancel()
@@ -42,7 +40,7 @@ Partial Public Class Form1
                         cancel()
                 End Select
 
-            Case CStr(6)        'hexdump
+            Case 6        'hexdump
                 cancel()
             Case Else
 
@@ -134,7 +132,7 @@ Partial Public Class Form1
                     lengte = l0
                     xf = NumFiles * 26 + 1024
                     z = getWord(xf - 24)
-                    lbs = z * 512 + 0
+                    lbs = z * 512
 
                     ' Example: previous end 40, l0 = 3 gives start 40, end 43, and 1536 bytes
                     ' copied to offset 20480.
@@ -444,10 +442,10 @@ Partial Public Class Form1
         emptyflag = False
     End Sub
     Private Sub Crunch()
-        Dim aantal As String
+        Dim aantal As Integer
         Dim naar_sector As Integer
         Dim n As Integer
-        Dim dupadr As Double
+        Dim dupadr As Integer
 
         ' Walks from the last entry back, so each move only shifts blocks after the gap being
         ' closed. The longblocks values for earlier gaps stay valid.

@@ -144,7 +144,7 @@ Partial Public Class Form1
                 End If
 
             Else
-                ListBox2.Items.Add("Diskblocknr: " + i.ToString + "  Filebloknr: " + (i - beginBl + 0).ToString)
+                ListBox2.Items.Add("Diskblocknr: " + i.ToString + "  Filebloknr: " + (i - beginBl).ToString)
             End If
 
             ' Units lie back to back in buff, e.g. block 3 starts at byte 1536 (3 * 512).
@@ -245,7 +245,7 @@ Partial Public Class Form1
 
     Private Sub showtext()
 
-        Dim mx As String = 0
+        Dim mx As Integer = 0
         If CheckBox3.Visible = True And CheckBox3.Checked = True Then
 
             'This procedure shows a single text block in the right listbox
@@ -394,7 +394,7 @@ Partial Public Class Form1
                 Case Else
                     txtbuf_count += 1
                     txtbuf(txtbuf_count) = 91
-                    tx1 = (buff(d)).ToString
+                    tx1 = buff(d).ToString
                     For e = 1 To Len(tx1)
                         txtbuf_count += 1
                         txtbuf(txtbuf_count) = Asc(Mid(tx1, e, 1))

@@ -686,10 +686,9 @@ Partial Class Form1
         End If
     End Sub
     ''' <summary>
-    ''' DS is Object, so with Option Strict Off the arithmetic below is late bound. The callers here
-    ''' pass 720 or 1440.
+    ''' DS is the new size in sectors; the callers here pass 720 or 1440.
     ''' </summary>
-    Private Sub NaarSector(ByVal DS As Object)
+    Private Sub NaarSector(ByVal DS As Integer)
         image_dsk = False
         ' inbuff is filled with &HE5 before the old image is copied in, so when the disk grows,
         ' sectors past the old length read &HE5.

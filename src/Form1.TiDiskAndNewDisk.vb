@@ -431,28 +431,28 @@ Partial Public Class Form1
 
     End Sub
     Private Sub mkcolorTI()
-        PictureBox1.BackColor = Color.FromArgb(-4144897)
-        Label67.BackColor = Color.FromArgb(-4144897)
-        Label68.BackColor = Color.FromArgb(-4144897)
-        Label65.BackColor = Color.FromArgb(-4144897)
-        Radio1.BackColor = Color.FromArgb(-4144897)
-        Radio2.BackColor = Color.FromArgb(-4144897)
-        Radio3.BackColor = Color.FromArgb(-4144897)
+        PictureBox1.BackColor = Color.FromArgb(192, 192, 255)
+        Label67.BackColor = Color.FromArgb(192, 192, 255)
+        Label68.BackColor = Color.FromArgb(192, 192, 255)
+        Label65.BackColor = Color.FromArgb(192, 192, 255)
+        Radio1.BackColor = Color.FromArgb(192, 192, 255)
+        Radio2.BackColor = Color.FromArgb(192, 192, 255)
+        Radio3.BackColor = Color.FromArgb(192, 192, 255)
         Label18.Visible = False
         Label19.Visible = False
         Label28.Visible = False
-        Lbl_create.BackColor = Color.FromArgb(-4144897)
+        Lbl_create.BackColor = Color.FromArgb(192, 192, 255)
         Lbl_create.Text = "Create a new TI-disk"
     End Sub
     Private Sub mkcolorPC()
-        PictureBox1.BackColor = Color.FromArgb(-4128832)
-        Label67.BackColor = Color.FromArgb(-4128832)
-        Label68.BackColor = Color.FromArgb(-4128832)
-        Label65.BackColor = Color.FromArgb(-4128832)
-        Radio1.BackColor = Color.FromArgb(-4128832)
-        Radio2.BackColor = Color.FromArgb(-4128832)
-        Radio3.BackColor = Color.FromArgb(-4128832)
-        Lbl_create.BackColor = Color.FromArgb(-4128832)
+        PictureBox1.BackColor = Color.FromArgb(192, 255, 192)
+        Label67.BackColor = Color.FromArgb(192, 255, 192)
+        Label68.BackColor = Color.FromArgb(192, 255, 192)
+        Label65.BackColor = Color.FromArgb(192, 255, 192)
+        Radio1.BackColor = Color.FromArgb(192, 255, 192)
+        Radio2.BackColor = Color.FromArgb(192, 255, 192)
+        Radio3.BackColor = Color.FromArgb(192, 255, 192)
+        Lbl_create.BackColor = Color.FromArgb(192, 255, 192)
         Lbl_create.Text = "Create a P-Code disk in a new TI-disk"
         Label17.Location = New Point(255, 430)
         Label18.Location = New Point(126, 376)
@@ -465,21 +465,21 @@ Partial Public Class Form1
         Label18.BringToFront()
         Label19.BringToFront()
         Label28.BringToFront()
-        Label18.BackColor = Color.FromArgb(-4128832)
-        Label19.BackColor = Color.FromArgb(-4128832)
-        Label28.BackColor = Color.FromArgb(-4128832)
+        Label18.BackColor = Color.FromArgb(192, 255, 192)
+        Label19.BackColor = Color.FromArgb(192, 255, 192)
+        Label28.BackColor = Color.FromArgb(192, 255, 192)
 
 
     End Sub
     Private Sub mkchange()
-        PictureBox1.BackColor = Color.FromArgb(-16192)
-        Label67.BackColor = Color.FromArgb(-4144897)
-        Label68.BackColor = Color.FromArgb(-4144897)
-        Label65.BackColor = Color.FromArgb(-4144897)
-        Radio1.BackColor = Color.FromArgb(-4144897)
-        Radio2.BackColor = Color.FromArgb(-4144897)
-        Radio3.BackColor = Color.FromArgb(-4144897)
-        Lbl_create.BackColor = Color.FromArgb(-16192)
+        PictureBox1.BackColor = Color.FromArgb(255, 192, 192)
+        Label67.BackColor = Color.FromArgb(192, 192, 255)
+        Label68.BackColor = Color.FromArgb(192, 192, 255)
+        Label65.BackColor = Color.FromArgb(192, 192, 255)
+        Radio1.BackColor = Color.FromArgb(192, 192, 255)
+        Radio2.BackColor = Color.FromArgb(192, 192, 255)
+        Radio3.BackColor = Color.FromArgb(192, 192, 255)
+        Lbl_create.BackColor = Color.FromArgb(255, 192, 192)
         Lbl_create.Text = "Current disk has been changed"
         Label67.Visible = False
         TextBox3.Visible = False
