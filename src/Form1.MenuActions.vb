@@ -488,16 +488,16 @@ Partial Public Class Form1
     Private Sub Label_MouseLeave(ByVal sender As System.Object, ByVal e As EventArgs) _
                         Handles Label1.MouseLeave, Label2.MouseLeave, Label3.MouseLeave, Label4.MouseLeave, Label5.MouseLeave, Label6.MouseLeave, Label7.MouseLeave, Label8.MouseLeave, Label9.MouseLeave, Label10.MouseLeave, Label11.MouseLeave, Label12.MouseLeave, Label13.MouseLeave, Label14.MouseLeave, Label15.MouseLeave, Label16.MouseLeave, Label0.MouseLeave
         ' Both the hover colour and the selected colour MediumBlue fall back to RoyalBlue here.
-        ' The help text then returns to the one for welke: help_sector for 4, help(welke) for 5 to
-        ' 6 and 12 to 14, and empty otherwise.
+        ' The help text then returns to the one for welke: help_sector for VB, help(welke) for EF
+        ' to SF and NP to NT, and empty otherwise.
         If CType(sender.backcolor, Color) = Color.Blue Or CType(sender.backcolor, Color) = Color.MediumBlue Then sender.backcolor = Color.RoyalBlue ' restore the color back to what it was originally...
         Label20.Text = ""
         Select Case welke
-            Case 4
+            Case VB
                 Label20.Text = help_sector
-            Case 5 To 6
+            Case EF To SF
                 Label20.Text = help(welke)
-            Case 12 To 14
+            Case NP To NT
                 Label20.Text = help(welke)
         End Select
 
