@@ -508,7 +508,7 @@ Partial Public Class Form1
     Private Sub ListBox1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListBox1.MouseDown
         Dim globalPoint As Point
         Dim relativePoint As Point
-        Dim avariant, lb1_sel As Integer
+        Dim regelnr, lb1_sel As Integer
         Dim movegood As Boolean
         globalPoint = MousePosition
         relativePoint = Me.PointToClient(globalPoint)
@@ -527,7 +527,7 @@ Partial Public Class Form1
                     ListBox1.SelectedIndex = lb1_sel
                     ListBox1.TopIndex = ListBox1.SelectedIndex
                     ' The row arrays are 1-based, while list indexes start at 0.
-                    avariant = lb1_sel + 1
+                    regelnr = lb1_sel + 1
                     fmenu = True
                     ListBox3.Items.Clear()
                     For i = 0 To 3
@@ -545,7 +545,7 @@ Partial Public Class Form1
                     If Explore = False Then
                         If CheckBox1.Checked Then
                             ' EMPTY and blank rows have no file and get no menu.
-                            If longnm(avariant) = "EMPTY" Or longnm(avariant) = "" Then
+                            If longnm(regelnr) = "EMPTY" Or longnm(regelnr) = "" Then
                                 movegood = False
                             Else
                                 ListBox3.Location = New System.Drawing.Point(166, relativePoint.Y - 85 - 8)
@@ -553,7 +553,7 @@ Partial Public Class Form1
 
                                 ' TEXT files get two extra entries, so the menu is taller and is
                                 ' moved up to stay above the pointer.
-                                If longkind(avariant) = "TEXT" Then
+                                If longkind(regelnr) = "TEXT" Then
                                     wclick = 2
                                     ListBox3.Items.Add("Save text to Windows")
                                     ListBox3.Items.Add("Edit text in Notepad")
@@ -562,7 +562,7 @@ Partial Public Class Form1
                                     ListBox3.Location = New System.Drawing.Point(166, relativePoint.Y - 129 + 6)
                                     PictureBox3.Location = New System.Drawing.Point(170, relativePoint.Y + 4 - 129 + 6)
                                 End If
-                                If longkind(avariant) = "DATA" Then
+                                If longkind(regelnr) = "DATA" Then
                                     wclick = 3
                                     ListBox3.Items.Add("Edit data in Notepad")
                                     ListBox3.Size = New System.Drawing.Point(220, 102)
@@ -572,9 +572,9 @@ Partial Public Class Form1
                                 End If
                                 ListBox3.Items.Add("Cancel")
 
-                                ListBox1.SelectedIndex = avariant - 1
+                                ListBox1.SelectedIndex = regelnr - 1
                                 ListBox1.TopIndex = Top_L1
-                                lb1_s = avariant - 1
+                                lb1_s = regelnr - 1
                             End If
                             If movegood = True Then
                                 ListBox3.Visible = True
@@ -585,13 +585,13 @@ Partial Public Class Form1
                                 PictureBox3.Visible = False
                             End If
                         Else
-                            If shortnm(avariant) = "EMPTY" Or shortnm(avariant) = "" Then
+                            If shortnm(regelnr) = "EMPTY" Or shortnm(regelnr) = "" Then
                                 movegood = False
                             Else
                                 ListBox3.Location = New System.Drawing.Point(166, relativePoint.Y - 85 - 8)
                                 PictureBox3.Location = New System.Drawing.Point(170, relativePoint.Y + 4 - 84 - 8)
 
-                                If shortkind(avariant) = "TEXT" Then
+                                If shortkind(regelnr) = "TEXT" Then
                                     wclick = 2
                                     ListBox3.Items.Add("Save text to Windows")
                                     ListBox3.Items.Add("Edit text in Notepad")
@@ -601,7 +601,7 @@ Partial Public Class Form1
                                     PictureBox3.Location = New System.Drawing.Point(170, relativePoint.Y + 4 - 129 + 6)
 
                                 End If
-                                If shortkind(avariant) = "DATA" Then
+                                If shortkind(regelnr) = "DATA" Then
                                     wclick = 3
                                     ListBox3.Items.Add("Edit data in Notepad")
                                     ListBox3.Size = New System.Drawing.Point(220, 102)
@@ -612,9 +612,9 @@ Partial Public Class Form1
                                 End If
                                 ListBox3.Items.Add("Cancel")
 
-                                ListBox1.SelectedIndex = avariant - 1
+                                ListBox1.SelectedIndex = regelnr - 1
                                 ListBox1.TopIndex = Top_L1
-                                lb1_s = avariant - 1
+                                lb1_s = regelnr - 1
                                 lb1_top = Top_L1
 
                             End If
@@ -700,7 +700,7 @@ Partial Public Class Form1
                 ' In the long view editfile is the mapped short row, so EMPTY rows and files share
                 ' the short numbering.
                 editfile = longblocks(klik, 2)
-                plaatsContens(longblocks(klik, 0), longblocks(klik, 1))
+                plaatsContent(longblocks(klik, 0), longblocks(klik, 1))
                 If longkind(klik) = "TEXT" Then
                     Gebruiken()
                     If tiD = False Then CheckBox3.Visible = True
@@ -714,7 +714,7 @@ Partial Public Class Form1
                 filename = longnm(klik)
             Else
                 editfile = klik
-                plaatsContens(shortblocks(klik, 0), shortblocks(klik, 1))
+                plaatsContent(shortblocks(klik, 0), shortblocks(klik, 1))
                 If shortkind(klik) = "TEXT" Then
                     Gebruiken()
                     CheckBox3.Visible = True

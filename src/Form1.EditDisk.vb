@@ -104,7 +104,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub get_pcode()
-        Dim l0 As Integer
+        Dim aantal_blocks As Integer
         Dim bt, x, z, xf, lengte, lengte_len As Integer
         Dim lbs As Integer
 
@@ -113,15 +113,15 @@ Partial Public Class Form1
             ' The import reads the 24-byte trailer that save_pcode writes at the end of the file:
             ' the big-endian block count, then bytes 4 to 25 of the old entry, whose name length
             ' (offset 4 of the trailer) must be below 16.
-            l0 = txtbuf(length_file - 24)
-            l0 = l0 << 8
-            l0 = l0 + txtbuf(length_file - 23)
+            aantal_blocks = txtbuf(length_file - 24)
+            aantal_blocks = aantal_blocks << 8
+            aantal_blocks = aantal_blocks + txtbuf(length_file - 23)
 
             bt = txtbuf(length_file - 20)
-            ' Only l0 > 0 with bt < 16 goes ahead. A zero count means no blocks, and the message
-            ' below is shown instead.
-            If l0 > 0 And bt < 16 Then
-                If Check_size(l0, 1) Then
+            ' Only aantal_blocks > 0 with bt < 16 goes ahead. A zero count means no blocks, and
+            ' the message below is shown instead.
+            If aantal_blocks > 0 And bt < 16 Then
+                If Check_size(aantal_blocks, 1) Then
 
                     ' NumFiles is raised before xf is computed, so xf is the new slot and xf - 24
                     ' is the end-block word of the slot before it. The new file starts where that
@@ -129,13 +129,13 @@ Partial Public Class Form1
                     NumFiles += 1
                     z = getWord(1040)
                     putWord(1040, z + 1)
-                    lengte = l0
+                    lengte = aantal_blocks
                     xf = NumFiles * 26 + 1024
                     z = getWord(xf - 24)
                     lbs = z * 512
 
-                    ' Example: previous end 40, l0 = 3 gives start 40, end 43, and 1536 bytes
-                    ' copied to offset 20480.
+                    ' Example: previous end 40, aantal_blocks = 3 gives start 40, end 43, and 1536
+                    ' bytes copied to offset 20480.
                     putWord(xf, z)
                     putWord(xf + 2, z + lengte)
 
@@ -218,52 +218,52 @@ Partial Public Class Form1
 
 
     Private Sub TextBox4_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox4.TextChanged
-        Dim ttt As String
+        Dim nm As String
         Dim p As Integer
 
         ' nm_change is set only by a mouse click, so text put in by code is not written to the
         ' image. The caret is saved because assigning Text moves it.
         If nm_change Then
             p = TextBox4.SelectionStart
-            ttt = remove_space(TextBox4.Text)
-            ttt = UCase(ttt)
+            nm = remove_space(TextBox4.Text)
+            nm = UCase(nm)
             ' 1030 is the name field of directory entry 0 (1024 + 0 * 26 + 6).
-            putName(ttt, 1030)
-            TextBox4.Text = ttt
+            putName(nm, 1030)
+            TextBox4.Text = nm
             TextBox4.SelectionStart = p
         End If
     End Sub
 
 
-    Private Sub TextBo6_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBox6.MouseDown
+    Private Sub TextBox6_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBox6.MouseDown
         nm_change = True
     End Sub
 
     Private Sub TextBox6_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox6.TextChanged
-        Dim ttt As String
+        Dim nm As String
         Dim p As Integer
 
         If nm_change Then
             p = TextBox6.SelectionStart
-            ttt = remove_space(TextBox6.Text)
-            ttt = UCase(ttt)
-            TextBox6.Text = ttt
+            nm = remove_space(TextBox6.Text)
+            nm = UCase(nm)
+            TextBox6.Text = nm
             TextBox6.SelectionStart = p
         End If
 
     End Sub
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Dim lgth As Integer
-        Dim cc As String
+        Dim adr As Integer
+        Dim nm As String
 
         dsk_change = True
 
         ' Name field at offset 6 of the entry, cut to 15 characters below.
-        lgth = editfile * 26 + 6 + 1024
-        cc = remove_space(TextBox6.Text)
-        cc = UCase(cc)
-        cc = Mid(cc, 1, 15)
-        putName(cc, lgth)
+        adr = editfile * 26 + 6 + 1024
+        nm = remove_space(TextBox6.Text)
+        nm = UCase(nm)
+        nm = Mid(nm, 1, 15)
+        putName(nm, adr)
         PictureBox5.Visible = False
         Lbl_create.Visible = False
         PictureBox2.Visible = False
@@ -293,15 +293,15 @@ Partial Public Class Form1
     End Sub
 
     Private Sub TextBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox2.TextChanged
-        Dim ttt As String
+        Dim nm As String
         Dim p As Integer
 
         If nm_change Then
             p = TextBox2.SelectionStart
-            ttt = remove_space(TextBox2.Text)
-            ttt = UCase(ttt)
-            putName(ttt, 1030)
-            TextBox2.Text = ttt
+            nm = remove_space(TextBox2.Text)
+            nm = UCase(nm)
+            putName(nm, 1030)
+            TextBox2.Text = nm
             TextBox2.SelectionStart = p
         End If
 
@@ -317,7 +317,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub txtDiskName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDiskName.TextChanged
-        Dim ttt As String
+        Dim nm As String
         Dim p As Integer
         Dim x1 As Integer
 
@@ -327,19 +327,19 @@ Partial Public Class Form1
 
         If nm_change Then
             p = txtDiskName.SelectionStart
-            ttt = remove_space(txtDiskName.Text)
-            ttt = UCase(ttt)
-            txtDiskName.Text = ttt
+            nm = remove_space(txtDiskName.Text)
+            nm = UCase(nm)
+            txtDiskName.Text = nm
             txtDiskName.SelectionStart = p
 
             ' The name is padded with spaces and cut to 10, so bytes 0 to 9 are always fully
             ' overwritten.
-            ttt += "               "
+            nm += "               "
 
-            ttt = Mid(ttt, 1, 10)
+            nm = Mid(nm, 1, 10)
 
-            For x1 = 1 To Len(ttt)
-                buff(x1 - 1) = Asc(Mid(ttt, x1, 1))
+            For x1 = 1 To Len(nm)
+                buff(x1 - 1) = Asc(Mid(nm, x1, 1))
             Next
 
         End If
@@ -358,16 +358,16 @@ Partial Public Class Form1
 
 
     Private Sub TextBox3_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox3.TextChanged
-        Dim ttt As String
+        Dim nm As String
         Dim p As Integer
 
         If nm_change Then
             p = TextBox3.SelectionStart
 
-            ttt = remove_space(TextBox3.Text)
-            ttt = UCase(ttt)
-            putName(ttt, 1030)
-            TextBox3.Text = ttt
+            nm = remove_space(TextBox3.Text)
+            nm = UCase(nm)
+            putName(nm, 1030)
+            TextBox3.Text = nm
             TextBox3.SelectionStart = p
         End If
     End Sub
@@ -438,7 +438,7 @@ Partial Public Class Form1
         ' The word at 1026 is 10 while a duplicate directory exists; remove_dup writes 6.
         putWord(1026, 10)
         dupdir = True
-        lbl(CH).Enabled = False
+        lbl(Ch).Enabled = False
         emptyflag = False
     End Sub
     Private Sub Crunch()
@@ -468,11 +468,11 @@ Partial Public Class Form1
                 buff(dupadr + 2048) = buff(dupadr)
             Next
         End If
-        lbl(CH).Enabled = False
+        lbl(Ch).Enabled = False
         emptyflag = False
         showFDR()
-        lbl(CH).BackColor = Color.LightSkyBlue
-        lbl(CH).ForeColor = Color.LightSeaGreen
+        lbl(Ch).BackColor = Color.LightSkyBlue
+        lbl(Ch).ForeColor = Color.LightSeaGreen
         emptyflag = False
 
     End Sub
@@ -516,7 +516,7 @@ Partial Public Class Form1
 
     Private Sub move_adress(ByVal vanaf As Integer, ByVal aantal As Integer)
         Dim x1 As Integer
-        Dim van As Integer
+        Dim x3 As Integer
         Dim startsector As Integer
         Dim groot As Integer
 
@@ -524,7 +524,7 @@ Partial Public Class Form1
         x1 = vanaf * 26 + 1024
         ' Every entry from vanaf to the last one has its start and end block lowered by the same
         ' count.
-        For van = vanaf To NumFiles
+        For x3 = vanaf To NumFiles
             startsector = getWord(x1)
             putWord(x1, startsector - aantal)
 
@@ -552,11 +552,11 @@ Partial Public Class Form1
         Dim naar As Integer
         Dim x1, x2, x3 As Integer
         Dim groot As Integer
-        Dim van As Integer
+        Dim aantal_blocks As Integer
         Dim aantal As Integer
         Dim startsector As Integer
 
-        van = 4
+        aantal_blocks = 4
 
         If NumFiles > 0 Then
             If FreeBlocks = 0 Then
@@ -567,10 +567,10 @@ Partial Public Class Form1
 
                 ' If the last free run is shorter than four blocks, the disk is compacted first
                 ' and the insert shrinks to whatever run remains.
-                If lastFreeBlock < van Then
+                If lastFreeBlock < aantal_blocks Then
                     Crunch()
-                    If lastFreeBlock < van Then
-                        van = lastFreeBlock
+                    If lastFreeBlock < aantal_blocks Then
+                        aantal_blocks = lastFreeBlock
                     End If
 
                 End If
@@ -578,7 +578,7 @@ Partial Public Class Form1
                 dsk_change = True
 
                 emptyflag = True
-                lbl(CH).Enabled = True
+                lbl(Ch).Enabled = True
 
                 x1 = vanaf * 26 + 1024
 
@@ -588,27 +588,27 @@ Partial Public Class Form1
                 ' 179199, the last byte in use. Bytes from there down to einde move up by aantal.
                 naar = (disc_sizeP - lastFreeBlock) * 512 - 1
                 einde = x2 * 512
-                aantal = van * 512
+                aantal = aantal_blocks * 512
 
                 ' Copies downward from the top, so the overlapping move never reads a byte it has
                 ' already overwritten.
                 For x2 = naar To einde Step -1
                     buff(x2 + aantal) = buff(x2)
                 Next
-                ' The opened gap of van blocks is filled with &HEA before the following entries
-                ' are moved up.
+                ' The opened gap of aantal_blocks blocks is filled with &HEA before the following
+                ' entries are moved up.
                 For x2 = einde To einde + aantal - 1
                     buff(x2) = &HEA
                 Next
 
-                ' Start and end block words of entry vanaf and all later entries rise by van
-                ' blocks.
+                ' Start and end block words of entry vanaf and all later entries rise by
+                ' aantal_blocks blocks.
                 For x3 = vanaf To NumFiles
                     startsector = getWord(x1)
-                    putWord(x1, startsector + van)
+                    putWord(x1, startsector + aantal_blocks)
 
                     groot = getWord(x1 + 2)
-                    putWord(x1 + 2, groot + van)
+                    putWord(x1 + 2, groot + aantal_blocks)
 
                     x1 = x1 + 26
 
@@ -633,30 +633,30 @@ Partial Public Class Form1
         Dim x3 As Integer
         Dim startsector As Integer
         Dim stgroot As Integer
-        Dim van As Integer
+        Dim aantal_blocks As Integer
 
 
-        van = 4
+        aantal_blocks = 4
         If FreeBlocks = 0 Then
             MessageBox.Show(
               "not enough space at disk to insert space")
             Return
         End If
 
-        If lastFreeBlock < van Then
+        If lastFreeBlock < aantal_blocks Then
             Call Crunch()
-            If lastFreeBlock < van Then
-                van = lastFreeBlock
+            If lastFreeBlock < aantal_blocks Then
+                aantal_blocks = lastFreeBlock
             End If
         End If
-        Call insert_space(vanaf, van)
+        Call insert_space(vanaf, aantal_blocks)
         x1 = editfile * 26 + 1024
         For x3 = editfile To NumFiles
             startsector = getWord(x1)
-            putWord(x1, startsector + van)
+            putWord(x1, startsector + aantal_blocks)
 
             stgroot = getWord(x1 + 2)
-            putWord(x1 + 2, stgroot + van)
+            putWord(x1 + 2, stgroot + aantal_blocks)
 
             x1 = x1 + 26
         Next
@@ -993,7 +993,7 @@ Partial Public Class Form1
     Private Sub Form1_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
 
-    Private Sub RadioButton(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio1.MouseClick, _
+    Private Sub Radio1_MouseClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Radio1.MouseClick, _
     Radio2.MouseClick, Radio3.MouseClick
 
         Select Case sender.name

@@ -22,9 +22,9 @@ Partial Public Class Form1
 
             ' we gone doen it
             If CheckBox1.Checked Then        'if you check the Long dirview, you can show the contents also
-                plaatsContens(longblocks(blnr, 0), longblocks(blnr, 1))
+                plaatsContent(longblocks(blnr, 0), longblocks(blnr, 1))
             Else
-                plaatsContens(shortblocks(blnr, 0), shortblocks(blnr, 1))
+                plaatsContent(shortblocks(blnr, 0), shortblocks(blnr, 1))
             End If
 
             ' The text view is only offered for entries whose kind is TEXT.
@@ -49,7 +49,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub plaatsContens(b As Integer, e As Integer)
+    Private Sub plaatsContent(b As Integer, e As Integer)
 
         'This procedure rearranges the content of de listbox1 and 2  for the charviewing of au block
 
@@ -206,9 +206,9 @@ Partial Public Class Form1
             selecteditem = Mid(ListBox1.SelectedItem, 5, 16)
             ListBox2.Items.Clear()
             If CheckBox1.Checked Then        'if you check the Long dirview, you can show the contents also
-                plaatsContens(longblocks(blnr, 0), longblocks(blnr, 1))
+                plaatsContent(longblocks(blnr, 0), longblocks(blnr, 1))
             Else
-                plaatsContens(shortblocks(blnr, 0), shortblocks(blnr, 1))
+                plaatsContent(shortblocks(blnr, 0), shortblocks(blnr, 1))
             End If
         End If
     End Sub
@@ -717,16 +717,16 @@ Partial Public Class Form1
     Private Sub maakblocks()
         Dim i As Integer
         Dim txbufPnt As Integer
-        Dim xtBufEndPnt As Integer
-        Dim xtBufPnt As Integer
-        Dim xtBufBegPnt As Integer
+        Dim tBufEndPnt As Integer
+        Dim tBufPnt As Integer
+        Dim tBufBegPnt As Integer
 
-        xtBufEndPnt = 1024
-        xtBufPnt = xtBufEndPnt - 1
+        tBufEndPnt = 1024
+        tBufPnt = tBufEndPnt - 1
         txbufPnt = 1
         ' Starts at 4: the two header blocks plus the last page. Each full page adds 2 more.
         aantalblocks = 4
-        xtBufBegPnt = 1
+        tBufBegPnt = 1
         Dim writing As Boolean
 
         writing = False
@@ -735,43 +735,43 @@ Partial Public Class Form1
 
             ' The remaining text fits in the current page, so it is copied and the page is padded
             ' out.
-            If (endtxt - xtBufPnt) < 0 Then
+            If (endtxt - tBufPnt) < 0 Then
 
-                For i = xtBufBegPnt To endtxt + 1
+                For i = tBufBegPnt To endtxt + 1
                     txbuf(txbufPnt) = tBuf(i)
                     txbufPnt += 1
                 Next
-                Do Until txbufPnt = xtBufEndPnt + 1
+                Do Until txbufPnt = tBufEndPnt + 1
                     txbuf(txbufPnt) = 0
                     txbufPnt += 1
                 Loop
                 writing = True
-                endtxt = xtBufEndPnt
+                endtxt = tBufEndPnt
 
             Else
                 ' Walks back to the last CR in the page; the lines maak_PTekst builds are far
                 ' shorter than 1024 bytes.
-                Do Until tBuf(xtBufPnt) = 13
-                    xtBufPnt = xtBufPnt - 1
+                Do Until tBuf(tBufPnt) = 13
+                    tBufPnt = tBufPnt - 1
                 Loop
 
-                For i = xtBufBegPnt To xtBufPnt
+                For i = tBufBegPnt To tBufPnt
                     txbuf(txbufPnt) = tBuf(i)
                     txbufPnt += 1
                 Next
-                xtBufPnt += 1
-                xtBufBegPnt = xtBufPnt
+                tBufPnt += 1
+                tBufBegPnt = tBufPnt
 
-                Do Until txbufPnt > xtBufEndPnt
+                Do Until txbufPnt > tBufEndPnt
                     txbuf(txbufPnt) = 0
                     txbufPnt += 1
                 Loop
-                xtBufEndPnt += 1024
-                xtBufPnt = xtBufPnt + 1023
+                tBufEndPnt += 1024
+                tBufPnt = tBufPnt + 1023
                 aantalblocks += 2
             End If
         Loop
-        endtxt = xtBufEndPnt
+        endtxt = tBufEndPnt
     End Sub
 
     ''' <summary>
@@ -1000,7 +1000,7 @@ Partial Public Class Form1
         CheckBox2.Checked = True
 
         blockdispl = True
-        plaatsContens(TextBox23.Text, TextBox23.Text)
+        plaatsContent(TextBox23.Text, TextBox23.Text)
     End Sub
 
     Private Sub Label22_Click(sender As Object, e As EventArgs) Handles Label22.Click
@@ -1040,7 +1040,7 @@ Partial Public Class Form1
         If tiD Then CheckBox2.Visible = True
         CheckBox2.Checked = True
         blockdispl = True
-        plaatsContens(TextBox23.Text, TextBox23.Text)
+        plaatsContent(TextBox23.Text, TextBox23.Text)
 
     End Sub
 
@@ -1098,10 +1098,10 @@ Partial Public Class Form1
 
 
         If TextBox23.Text <> "" Then
-            plaatsContens(TextBox23.Text, TextBox23.Text)
+            plaatsContent(TextBox23.Text, TextBox23.Text)
         Else
             ' An empty box leaves dgt at 0, so unit 0 is shown.
-            plaatsContens(0, 0)
+            plaatsContent(0, 0)
         End If
 
         If TextBox23.Text <> "" Then

@@ -14,12 +14,12 @@ Partial Public Class Form1
     ''' MouseLeave handler is the only place that hides the hint.
     ''' </summary>
     Private Sub Textbox15_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TextBox15.MouseMove
-        label30.visible = True
+        Label30.Visible = True
     End Sub
     
 
     Private Sub Textbox15_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox15.MouseLeave
-        label30.visible = False
+        Label30.Visible = False
     End Sub
     Private Sub Textbox13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox13.Click
         My.Computer.Clipboard.SetText("https://drive.google.com/drive/folders/EXAMPLE_FOLDER_ID?usp=sharing")
@@ -31,12 +31,12 @@ Partial Public Class Form1
     ''' Label31.
     ''' </summary>
     Private Sub Textbox13_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TextBox13.MouseMove
-        label32.visible = True
+        Label32.Visible = True
 
     End Sub
 
     Private Sub Textbox13_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox13.MouseLeave
-        label32.visible = False
+        Label32.Visible = False
 
     End Sub
     Private Sub Textbox14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox14.Click
@@ -44,12 +44,12 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Textbox14_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TextBox14.MouseMove
-        label31.visible = True
+        Label31.Visible = True
 
     End Sub
 
     Private Sub Textbox14_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox14.MouseLeave
-        label31.visible = False
+        Label31.Visible = False
 
     End Sub
 #End Region

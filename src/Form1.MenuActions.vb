@@ -145,7 +145,7 @@ Partial Public Class Form1
         If tiD Then CheckBox2.Visible = True
         CheckBox2.Checked = True
         blockdispl = True
-        plaatsContens(TextBox23.Text, TextBox23.Text) ' gaat van txtbuf naar listbox1
+        plaatsContent(TextBox23.Text, TextBox23.Text) ' gaat van txtbuf naar listbox1
     End Sub
     Private Sub showFDR()
 
@@ -734,12 +734,12 @@ Partial Public Class Form1
             resave() ' InBuff as DSK written
 
             ' open nieuwe disk met dezelfde naam
-            If space Then disk_name = SaveFileDialog1.FileName.ToString()
+            If Space Then disk_name = SaveFileDialog1.FileName.ToString()
         End If
 
-        ' space is checked after resave, which calls vul_inBuff. When space is set, the saved disk
+        ' Space is checked after resave, which calls vul_inBuff. When Space is set, the saved disk
         ' is read back and its directory is shown for the matching disk type.
-        If space Then
+        If Space Then
             leesopnieuw()
             If PDisk Then
                 showFDR()
@@ -751,7 +751,7 @@ Partial Public Class Form1
     Private Sub resave()
         vul_inBuff() ' en maak disk
 
-        If space Then
+        If Space Then
             txt_filenaam.Text = file_out
             Dim Write As FileStream
             If System.IO.File.Exists(file_out) Then
@@ -770,7 +770,7 @@ Partial Public Class Form1
 
                 Catch ex As Exception
                     MsgBox("Disk not saved. Wait until the program, where the disk is opened, is ready and try again.")
-                    space = False
+                    Space = False
 
                 End Try
             Else
@@ -786,7 +786,7 @@ Partial Public Class Form1
             End If
 
         End If
-        Label29.Visible = space
+        Label29.Visible = Space
         Label29.Text = "SAVED"
         Timer1.Interval = 2000
         Timer1.Start()

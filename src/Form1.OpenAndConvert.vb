@@ -512,7 +512,7 @@ Partial Class Form1
         Label2.Text = "Save as " & image & vbCrLf & imageSect
     End Sub
     Private Sub image_2_dsk() 'maakt buff() exact als image
-        Dim N As Long, M As Integer, Blknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
+        Dim N As Long, M As Integer, tracknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
         Dim wspace As Long
         Dim stop_track As Boolean = False
         Dim backcount As Integer = 0
@@ -537,15 +537,15 @@ Partial Class Form1
                 ' target offset would pass length_dsk, so a short last record is not copied.
                 If N + 278 > length_dsk Then stop_track = True
                 If stop_track = False Then
-                    Blknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2)
+                    tracknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2)
                     If sdsk = 0 Then
-                        gtrack = Blknr 'gtrack= track
-                        backcount = Blknr
+                        gtrack = tracknr 'gtrack= track
+                        backcount = tracknr
                     Else
                         ' On the second side the track byte counts down, so it is mirrored past
                         ' the last first-side track. With backcount 39, byte 39 gives track 40 and
                         ' byte 0 gives track 79.
-                        gtrack = (backcount - Blknr) + backcount + 1 'gtrack= track
+                        gtrack = (backcount - tracknr) + backcount + 1 'gtrack= track
                     End If
 
                     ' The target offset is (track * sectors per track + sector) * 256. For
@@ -757,7 +757,7 @@ Partial Class Form1
     End Sub
     Private Sub dsk_2_image()
         'moet geen naarinbuff, maar direct schrijven
-        Dim N As Long, M As Integer, Blknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
+        Dim N As Long, M As Integer, tracknr As Integer, sdsk As Integer, gtrack As Integer, recnr As Integer
         Dim wspace As Long
         Dim stop_track As Boolean = False
         Dim backcount As Integer = 0
@@ -778,15 +778,15 @@ Partial Class Form1
                 If stop_track = False Then
                     'gtrack *256*9 + recnr*256 =disc_image
                     'getrack; lees eerste 3 bytes, byte4 is sector
-                    Blknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2)
+                    tracknr = inbuff(N) : sdsk = inbuff(N + 1) : recnr = inbuff(N + 2)
                     ' This uses the same track and offset rule as image_2_dsk, but the data goes
                     ' the other way. buff is written into inbuff in place, so the headers and gaps
                     ' between sectors stay as they were.
                     If sdsk = 0 Then
-                        gtrack = Blknr 'gtrack= track
-                        backcount = Blknr
+                        gtrack = tracknr 'gtrack= track
+                        backcount = tracknr
                     Else
-                        gtrack = (backcount - Blknr) + backcount + 1 'gtrack= track
+                        gtrack = (backcount - tracknr) + backcount + 1 'gtrack= track
                     End If
                     wspace = gtrack * sect_track   'sect-track =9
                     wspace = wspace + recnr

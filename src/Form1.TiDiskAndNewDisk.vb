@@ -46,7 +46,7 @@ Partial Public Class Form1
         move1 = True
         lbl(EF).Text = "Show FDR"
         ListBox1.Items.Clear()
-        plaatsContens(TextBox23.Text, TextBox23.Text)
+        plaatsContent(TextBox23.Text, TextBox23.Text)
         Dim regel = ""
         ' Every directory entry is 26 bytes starting at 1024. Entry 0 reads 3 words, a 1+7
         ' byte name and 6 words. Each later entry reads 3 words, a 1+15 byte name and 2 words.

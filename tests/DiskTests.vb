@@ -292,7 +292,7 @@ Public Class DiskTests
         Ui.Run("TextBox3_MouseDown", f.TextBox3, Nothing)
         f.TextBox3.Text = "games"
         f.Radio1.Checked = True
-        Ui.Run("RadioButton", f.Radio1, EventArgs.Empty)
+        Ui.Run("Radio1_MouseClick", f.Radio1, EventArgs.Empty)
         Dim out As String = Ui.AnswerNew("newti.dsk")
         f.Button2.PerformClick()
         Dim img() As Byte = File.ReadAllBytes(out)

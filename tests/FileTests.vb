@@ -134,7 +134,7 @@ Public Class FileTests
         Ui.FileMenu(0, 0)
         Assert.True(f.TextBox6.Visible)
         Assert.Equal("A1", f.TextBox6.Text)
-        Ui.Run("TextBo6_MouseDown", f.TextBox6, Nothing)
+        Ui.Run("TextBox6_MouseDown", f.TextBox6, Nothing)
         f.TextBox6.Text = "a very long name.data"
         f.Button3.PerformClick()
         Assert.NotNull(Ui.Entry("AVERYLONGNAME.D"))
