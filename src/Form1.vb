@@ -11,7 +11,7 @@ Partial Public Class Form1
     Public Sub New()
         InitializeComponent()
 
-        ' Start-up values that Form1_Load and the jobs read first.
+        ' Start-up values that Form1_Load and the menu actions read first.
         OP = 0 : SA = 1 : MP = 2 : DA = 3 : VB = 4 : EF = 5 : SF = 6 : GP = 7
         GT = 8 : GD = 9 : DM = 10 : Ch = 11 : NP = 12 : ST = 13 : NT = 14
         LabNames = New String() {"Open disk", "Save disk", "Save as", "New disk date", "View block", _

@@ -31,7 +31,7 @@ Public Class DiskTests
         OpenDisk("ti.dsk", Ui.TiImage("TIFILES", New PFile("FILE1", 0, 20, {})))
         Assert.Equal("View sector", f.Label4.Text)
         Assert.Contains(Ui.Items(f.ListBox1), Function(r) r.StartsWith("FILE1") AndAlso r.EndsWith("34-53"))
-        Assert.False(f.Label7.Enabled) ' no P-code jobs on a TI disk
+        Assert.False(f.Label7.Enabled) ' no P-code actions on a TI disk
 
         Dim alien(9999) As Byte
         For i = 0 To alien.Length - 1 : alien(i) = 65 : Next

@@ -209,7 +209,7 @@ Module Ui
         Reload(name, PcodeImage("WORK", files))
     End Sub
 
-    ''' <summary>Writes the image as if opened before and clicks Reload (job 3).</summary>
+    ''' <summary>Writes the image as if opened before and clicks Reload.</summary>
     Sub Reload(name As String, image() As Byte)
         Dim img As String = TempFile(name)
         File.WriteAllBytes(img, image)
